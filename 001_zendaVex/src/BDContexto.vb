@@ -1,0 +1,5 @@
+''' <summary>
+''' Empty class; it declares no members, state or behavior.
+''' </summary>
+Public Class BDContexto
+End Class

@@ -1,0 +1,5 @@
+''' <summary>
+''' Declares no members; the XAML window holds only an empty grid.
+''' </summary>
+Public Class dxwGenerica
+End Class
