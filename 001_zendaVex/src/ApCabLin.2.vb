@@ -232,7 +232,7 @@ Partial Public Class ApCabLin
                                         ' base table and assigns the result even when it is 0 or
                                         ' less.
                                         LookUp.MaxLength = GetMaxlenght(bdEntidad, NombreTablaBase, beFieldName.ParentBinding.Path.Path)
-                                        If child.propiedadests.NombreCampo IsNot Nothing Then child.propiedadests.NombreCampo = NothingAVacio(CType(child, tsLayoutItem).Name)
+                                        If child.propiedadests.NombreCampo Is Nothing Then child.propiedadests.NombreCampo = NothingAVacio(CType(child, tsLayoutItem).Name)
                                         AddHandler CType(LookUp, FrameworkElement).SourceUpdated, AddressOf _CampoActualizado
                                         AddHandler LookUp.Validate, AddressOf _ValidarControl
                                         AddHandler LookUp.GotFocus, AddressOf _ObtieneFoco

@@ -195,7 +195,7 @@ Partial Public Class ApCabLin
                         Dim Columna As tsGridColumn = TryCast(DirectCast(ObjetoActual, tsGridControl).CurrentColumn, tsGridColumn)
                         ' Enter moves to the next cell unless the current column captures Enter
                         ' itself.
-                        If Not (Columna IsNot Nothing And Columna.CapturarEnter) Then
+                        If Not (Columna IsNot Nothing AndAlso Columna.CapturarEnter) Then
                             DirectCast(ObjetoActual, tsGridControl).View.MoveNextCell()
                             e.Handled = True
                         End If

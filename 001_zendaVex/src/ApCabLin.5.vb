@@ -246,8 +246,8 @@ Partial Public Class ApCabLin
                                 Try
 
 
-                                    If dr.Rejillas.Any(Function(r) r.NombreLayout = Rejilla.Parent.GetType.ToString() & "-" & Rejilla.Name) Then
-                                        Dim dise = dr.Rejillas.Where(Function(r) r.NombreLayout = Rejilla.Parent.GetType.Name & "-" & Rejilla.Name).First
+                                    If dr.Rejillas.Any(Function(r) r.Nombre = Rejilla.Name) Then
+                                        Dim dise = dr.Rejillas.Where(Function(r) r.Nombre = Rejilla.Name).First
                                         Rejilla.RestoreLayoutFromStream(New MemoryStream(dise.Diseño))
 
                                     End If

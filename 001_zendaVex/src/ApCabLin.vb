@@ -70,10 +70,10 @@ Partial Public Class ApCabLin
     Public Event ImprimirPlantilla As ImprimirPlantillaEventHandler
     Public Event EjecutarAccion As EjecutarAccionEventHandler
 
-    Public Property ControlesTS() As List(Of tsLayoutItem)  'Controles administrados por Torvinor
-    Public Property ObjetosContenedores() As List(Of Object)
-    Public Property Lineas() As List(Of tsGridControl)  'Lista de grids (unos visibles otros porque contiene las cabeceras de los grids visibles) que por tanto se cargan con el enlace de datos codeprovider
-    Public Property ObjetosSeleccionables() As List(Of ObjetoSeleccionable)  'Lista de objetos que pueden ser seleccionados o desplazados (grid, subgrid...)
+    Public Property ControlesTS() As New List(Of tsLayoutItem)  'Controles administrados por Torvinor
+    Public Property ObjetosContenedores() As New List(Of Object)
+    Public Property Lineas() As New List(Of tsGridControl)  'Lista de grids (unos visibles otros porque contiene las cabeceras de los grids visibles) que por tanto se cargan con el enlace de datos codeprovider
+    Public Property ObjetosSeleccionables() As New List(Of ObjetoSeleccionable)  'Lista de objetos que pueden ser seleccionados o desplazados (grid, subgrid...)
     Public Property ObjetoActual() As Object    'Control que tiene el foco actualmente
     Public Property ContenedorCL() As g  'Contenedor en el que está el control objetoActual
     Public Property DataContext() As Object 'Clase de datos que se enlaza

@@ -474,14 +474,15 @@ Public Class ContenedorAplicacion
             d.DefaultExt = ".xlsx"
             Dim excelDocumentFormat As DocumentFormat
             Dim memoryStreams As New List(Of IO.Stream)
-            Select Case IO.Path.GetExtension(d.FileName).ToLower
-                Case ".xls"
-                    excelDocumentFormat = DocumentFormat.Xls
-                Case ".xlsx"
-                    excelDocumentFormat = DocumentFormat.Xlsx
-            End Select
 
             If d.ShowDialog Then
+                ' The format follows the name chosen in the dialog.
+                Select Case IO.Path.GetExtension(d.FileName).ToLower
+                    Case ".xls"
+                        excelDocumentFormat = DocumentFormat.Xls
+                    Case ".xlsx"
+                        excelDocumentFormat = DocumentFormat.Xlsx
+                End Select
                 Dim mStream As New MemoryStream
                 Dim i As Integer = 0
 

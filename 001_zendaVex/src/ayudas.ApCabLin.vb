@@ -331,7 +331,7 @@ Partial Public Class ApCabLin
                 Apcl.Estado = EstadosCablin.AplicacionSinIndice
             End If
             Dim ventana As New dxwGenerica
-            ventana.Content = Aplicacion
+            ventana.Content = gr
             ' The splash screen is closed on both the success and the failure path.
             If DXSplashScreen.IsActive Then DXSplashScreen.Close()
             Return ventana

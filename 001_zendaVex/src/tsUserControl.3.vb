@@ -246,12 +246,11 @@ Partial Public MustInherit Class tsUserControl
     ''' </summary>
     Public Shared Function ActivaPestaña(ByVal Dg As DocumentGroup, ByVal idPestaña As String) As Boolean
 
-        ' The closing handler is attached only when the shared manager is first set, so it is
-        ' registered once, not once per screen.
+        ' The closing handler is attached once to the shared manager, whichever screen set it.
         If ApCabLin.dm Is Nothing Then
             ApCabLin.dm = LayoutItemsHelper.GetDockLayoutManager(Dg)
-            AddHandler ApCabLin.dm.DockItemClosing, AddressOf Cerrando_Docitem
         End If
+        EnlazaCerrandoDocitem()
 
         'Establecemos si la aplicación ya está ejecutándose y lo mostramos
         'en caso de que el panel esté desactivado.
@@ -284,8 +283,8 @@ Partial Public MustInherit Class tsUserControl
                 GrupoDocumentos = DocumentGroup
                 If ApCabLin.dm Is Nothing Then
                     ApCabLin.dm = LayoutItemsHelper.GetDockLayoutManager(DocumentGroup)
-                    AddHandler ApCabLin.dm.DockItemClosing, AddressOf Cerrando_Docitem
                 End If
+                EnlazaCerrandoDocitem()
 
 
                 Dim dpcontenedores As IEnumerable(Of BaseLayoutItem)
@@ -327,6 +326,19 @@ Partial Public MustInherit Class tsUserControl
     ''' Releases the record lock when a tab holding an f container closes. Exceptions are swallowed,
     ''' so a failure here never stops the tab from closing.
     ''' </summary>
+    Private Shared dmConCerrandoDocitem As DockLayoutManager
+
+    ''' <summary>
+    ''' Attaches Cerrando_Docitem to ApCabLin.dm once, whether a tsUserControl, ApCabLin or
+    ''' ApLineas screen set the shared manager.
+    ''' </summary>
+    Private Shared Sub EnlazaCerrandoDocitem()
+        If ApCabLin.dm IsNot Nothing AndAlso ApCabLin.dm IsNot dmConCerrandoDocitem Then
+            AddHandler ApCabLin.dm.DockItemClosing, AddressOf Cerrando_Docitem
+            dmConCerrandoDocitem = ApCabLin.dm
+        End If
+    End Sub
+
     Private Shared Sub Cerrando_Docitem(sender As Object, e As DevExpress.Xpf.Docking.Base.ItemCancelEventArgs)
 
         Try

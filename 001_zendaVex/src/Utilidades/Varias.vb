@@ -28,13 +28,17 @@ Public Class Varias
     Public Shared Function ByteArraytoBitmapImage(ByVal byteArray As Byte()) As Media.Imaging.BitmapImage
         Dim _Memory = New MemoryStream(byteArray)
         Dim _BitmapImage As New Media.Imaging.BitmapImage()
+        _BitmapImage.BeginInit()
         _BitmapImage.StreamSource = _Memory
+        _BitmapImage.EndInit()
         Return _BitmapImage
     End Function
 
     Public Shared Function StreamToBitmapImage(ByVal st As Stream) As Media.Imaging.BitmapImage
         Dim _BitmapImage As New Media.Imaging.BitmapImage()
+        _BitmapImage.BeginInit()
         _BitmapImage.StreamSource = st
+        _BitmapImage.EndInit()
         Return _BitmapImage
     End Function
 
