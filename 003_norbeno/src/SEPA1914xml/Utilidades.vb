@@ -59,11 +59,13 @@ Namespace SEPA1914xml
 
                     oPaymentInstructionInformation.PmtMtd = PaymentMethod2Code.DD
                     oPaymentInstructionInformation.BtchBookg = True
+                    oPaymentInstructionInformation.BtchBookgSpecified = True
                     ' NbOfTxs is a String, and the Integer count is converted to text implicitly.
                     oPaymentInstructionInformation.NbOfTxs = AcreedorActivo.DatosRecibo.Count
                     ' MidpointRounding.AwayFromZero rounds 12.345 to 12.35, where the default
                     ' banker's rounding would give 12.34.
                     oPaymentInstructionInformation.CtrlSum = Math.Round(AcreedorActivo.DatosRecibo.Sum(Function(x) x.Importe), 2, MidpointRounding.AwayFromZero)
+                    oPaymentInstructionInformation.CtrlSumSpecified = True
 
                     ' These totals span all creditors and feed the header. The header sum is the
                     ' total of the already rounded block sums.
