@@ -118,6 +118,7 @@ namespace IronOcr
                     {
                         Console.WriteLine("无效的 PDF 路径，这是忽略为：" + path + "。 请查看文档。");
                     }
+                    continue;
                 }
                 try
                 {
@@ -323,7 +324,7 @@ namespace IronOcr
             }
             catch (Exception e)
             {
-                throw new FileLoadException($@"There was a problem extracting images from a .pdf file. Is the file maybe open or in use?  Details: {0}", e);
+                throw new FileLoadException($@"There was a problem extracting images from a .pdf file. Is the file maybe open or in use?  Details: {e.Message}", e);
             }
         }
 
@@ -558,7 +559,7 @@ namespace IronOcr
                 // An engine is requested per page inside the parallel body, not once per call.
                 var tesseractEngine = ReadOcr(image);
                 var tesseractPage = tesseractEngine.Process(image);
-                page.Accuracy = tesseractPage.MeanConfidence;
+                page.Accuracy = tesseractPage.GetMeanConfidence();
                 // The argument is the 0-based page number written into the hOCR output.
                 page.HOCROutput = tesseractPage.GetHOCRText(0);
                 page.BlockText = tesseractPage.GetText();
@@ -608,7 +609,7 @@ namespace IronOcr
                         }
                     } while (resultIter.Next(PageIteratorLevel.TextLine, PageIteratorLevel.Word));
 
-                } while (resultIter.Next(PageIteratorLevel.Block, PageIteratorLevel.TextLine));
+                } while (resultIter.Next(PageIteratorLevel.TextLine));
                 //crop allocated memory
                 if (CropArea.HasValue && CropArea.Value != null)
                 {
@@ -629,7 +630,7 @@ namespace IronOcr
         }
 
         /// <summary>
-        /// Splits a multi-page image into one bitmap per frame by re-encoding each frame as TIFF. A
+        /// Splits a multi-page image into one bitmap per frame by copying each frame and its resolution. A
         /// single-frame image still comes back as a new copy. If the frame count cannot be read,
         /// the original bitmap is returned as the only entry.
         /// </summary>
@@ -654,11 +655,10 @@ namespace IronOcr
                 // This changes the active frame of the caller's bitmap, which stays on the last
                 // frame afterwards.
                 image.SelectActiveFrame(FrameDimension.Page, PageIndex);
-                // The stream is left open because a bitmap from Image.FromStream needs its stream
-                // for as long as the bitmap lives.
-                var stream = new MemoryStream();
-                image.Save(stream, System.Drawing.Imaging.ImageFormat.Tiff);
-                ReturnList.Add((Bitmap)Image.FromStream(stream));
+                var frame = new Bitmap(image);
+                if (image.HorizontalResolution > 0 && image.VerticalResolution > 0)
+                    frame.SetResolution(image.HorizontalResolution, image.VerticalResolution);
+                ReturnList.Add(frame);
             }
 
             return ReturnList;
