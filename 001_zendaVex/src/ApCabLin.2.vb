@@ -217,8 +217,8 @@ Partial Public Class ApCabLin
                                     Else
                                         Debug.Write("este no")
                                     End If ' si no hay campo enlazado no intentamos hacer nada mas
-                                Case GetType(Grid.LookUp.LookUpEdit)
-                                    Dim LookUp As Grid.LookUp.LookUpEdit = child.content
+                                Case GetType(DevExpress.Xpf.Grid.LookUp.LookUpEdit)
+                                    Dim LookUp As DevExpress.Xpf.Grid.LookUp.LookUpEdit = child.content
                                     LookUp.ValidateOnTextInput = False
                                     LookUp.Style = CType(uc.FindResource("tsStyle"), Style)
                                     NumeroObjetos += 1

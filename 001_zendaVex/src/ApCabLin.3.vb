@@ -136,10 +136,10 @@ Partial Public Class ApCabLin
                                  End Sub), DispatcherPriority.ContextIdle)
                         End If
                     Case EstadosCablin.Nuevo
-                        ' Coming from NONE keeps the record already loaded. Any other origin
+                        ' Coming from SinDatos keeps the record already loaded. Any other origin
                         ' replaces it with a fresh blank record and auxiliary sources, and leaves
                         ' ValidarControles False.
-                        If EstadoAnterior <> EstadosCablin.NONE Then
+                        If EstadoAnterior <> EstadosCablin.SinDatos Then
                             ValidarControles = False
                             EstableceDataContext(Nothing, False)
                             EstableceOrigenDatosAuxiliares(False)
@@ -380,7 +380,7 @@ Partial Public Class ApCabLin
                             ' failures while doing so are ignored. Throw rethrows the original
                             ' exception to the outer handlers.
                             Try
-                                Dim Datos As String = Utilidades.Serializar(DataContext)
+                                Dim Datos As String = norbeno.Utilidades.Serializar(DataContext)
                                 Dim ex2 As New Exception("Error en SaveChanges. Estado:" & Estado.ToString & " Datos del registro" & Datos & " " & ex.Message, ex)
                                 If DelegadoErrorNoControlado IsNot Nothing Then
                                     DelegadoErrorNoControlado.Invoke(Me, ex2)

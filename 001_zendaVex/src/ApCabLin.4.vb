@@ -156,7 +156,7 @@ Partial Public Class ApCabLin
                 ' item.
                 If tmpt And capturaensterenelobjeto Then
                     ' First throws if the focused control is not in ObjetosSeleccionables.
-                    Dim actual = ObjetosSeleccionables.Where(Function(a) a.numeroObjeto = numeroobjeto).First
+                    Dim actual = ObjetosSeleccionables.Where(Function(a) a.Clave = numeroobjeto).First
                     Dim pos As Integer = ObjetosSeleccionables.IndexOf(actual)
                     ' Wraps from the last entry back to the first and skips entries whose
                     ' UsualCorreccion is False. The current control is reached again only after a

@@ -118,7 +118,7 @@ Partial Public Class ApCabLin
                     Throw New TSException("No tiene permiso para abrir esta aplicación", "PERMISO_DENEGADO")
                 Else
                     ApCL.Estado = EstadosCablin.SinDatos
-                    Dim Cntr As New g(ApCL, Aplicacion, pan)
+                    Dim Cntr As New ContenedorCabLin(ApCL, Aplicacion, pan)
                     Cntr.btAyuda.IsVisible = (Not FuncionAyuda Is Nothing)
                     Cntr.MenuDiseño.IsVisible = (Not FuncionDiseño Is Nothing)
                     ApCL.ErroresValidacion = New ErroresValidacion(Cntr.lpMensajes)
@@ -223,7 +223,7 @@ Partial Public Class ApCabLin
                         ' The default layout is captured before any saved layout is applied, so it
                         ' still holds the untouched design.
                         Me.DiseñoOriginal = Me.ContenedorCL.ObtieneDiseñoActual
-                        DiseñoODB = Me.DelegadoDiseño(Me.bdEntidad, OperacionDiseñoEnum.Leer, Me.uc.GetType.ToString, "", True, Nothing)
+                        DiseñoODB = Me.DelegadoDiseño(Me.bdEntidad, OperacionDiseñoEnum.ABRIR, Me.uc.GetType.ToString, "", True, Nothing)
                         If DiseñoODB IsNot Nothing Then
 
                             Dim dr As New DiseñoRejillas
@@ -252,7 +252,7 @@ Partial Public Class ApCabLin
 
                                     End If
                                 Catch exr As Exception
-                                    If Me.DelegadoErrorNoControlado IsNot Nothing Then Me.DelegadoErrorNoControlado(Me, exr)
+                                    If Me.DelegadoErrorNoControlado IsNot Nothing Then Me.DelegadoErrorNoControlado.Invoke(Me, exr)
                                 End Try
                             Next
 
@@ -260,7 +260,7 @@ Partial Public Class ApCabLin
                         End If
 
                     Catch ex As Exception
-                        If Me.DelegadoErrorNoControlado IsNot Nothing Then Me.DelegadoErrorNoControlado(Me, ex)
+                        If Me.DelegadoErrorNoControlado IsNot Nothing Then Me.DelegadoErrorNoControlado.Invoke(Me, ex)
                     End Try
                 End If
 

@@ -24,18 +24,29 @@ Partial Public Class ApCabLin
     Public Delegate Sub EnlazarEventHandler(Celda As EditGridCellData, Defecto As Boolean)
     Public Delegate Sub ImprimirPlantillaEventHandler(sender As Object, e As ItemClickEventArgs, idPlantilla As Integer)
     Public Delegate Sub EjecutarAccionEventHandler(sender As Object, e As ItemClickEventArgs, idAccion As Integer)
+    Public Delegate Sub Ayuda(Codigo As String)
+    Public Delegate Function Diseño(bd As Object, Operacion As OperacionDiseñoEnum, CodigoAplicacion As String, ByRef Descripcion As String, ByRef TodosUsuarios As Boolean, DiseñoRejillas As Byte()) As Byte()
+    Public Delegate Sub AntesGuardarEventHandler(sender As Object, e As ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable)
+    Public Delegate Sub AntesEliminarEventHandler(sender As Object, e As ItemClickEventArgs, ByRef Cancelar As Boolean, ByRef MensajesError As Hashtable)
+    Public Delegate Sub DespuesEliminarEventHandler(sender As Object)
+    Public Delegate Sub DespuesGuardarEventHandler(sender As Object, e As ItemClickEventArgs, Cancelado As Boolean)
+    Public Delegate Sub CampoActualizadoEventHandler(sender As Object, e As System.Windows.Data.DataTransferEventArgs)
+    Public Delegate Sub ValidarControlEventHandler(sender As Object, e As ValidationEventArgs, ByRef ErrorValidacion As ErrorValidacion, ByRef ValorOriginalCambiado As Object)
+    Public Delegate Sub EstadoCambiadoEventHandler(EstadoAnterior As EstadosCablin, EstadoNuevo As EstadosCablin)
+    Public Delegate Sub DespuesObtenerControlesTSEventHandler()
+    Public Delegate Sub CargadoEventHandler()
 
     ''' <summary>
     ''' This handler is shared by every instance and finds its ApCabLin through the panel content.
-    ''' The type checks are exact, so subclasses of g or ContenedorLineas are not refreshed.
+    ''' The type checks are exact, so subclasses of ContenedorCabLin or ContenedorLineas are not refreshed.
     ''' </summary>
     Private Shared Sub dm_DockItemActivated(sender As Object, ea As DevExpress.Xpf.Docking.Base.DockItemActivatedEventArgs) Handles dm.DockItemActivated
         If Not ea.Item Is Nothing AndAlso ea.Item.GetType() Is GetType(DocumentPanel) Then
             Dim dp As DocumentPanel = ea.Item
 
             Dim content As Object = dp.Content
-            If content.GetType Is GetType(g) Then
-                Dim apNew As ApCabLin = CType(content, g).Aplicacion
+            If content.GetType Is GetType(ContenedorCabLin) Then
+                Dim apNew As ApCabLin = CType(content, ContenedorCabLin).Aplicacion
                 ' This does not clear Refrescar itself, because RefrescaUC clears both flags in
                 ' its Finally block. A panel with DeshabilitarRefresco keeps its pending flag.
                 If apNew.Refrescar And Not apNew.DeshabilitarRefresco Then
@@ -253,7 +264,7 @@ Partial Public Class ApCabLin
             ' With no current row, delete is always disabled and export follows the permission.
             If item Is Nothing Then
                 For Each m As Object In CType(sender, ContextMenu).Items
-                    Select Case m.tag.ObjetoNothingAVacio
+                    Select Case ObjetoNothingAVacio(m.tag)
                         Case "MI_ELIMINA"
                             Dim tsgc1 As tsGridControl = CType(CType(sender, ContextMenu).PlacementTarget, tsGridControl)
                             m.isenabled = False
@@ -268,7 +279,7 @@ Partial Public Class ApCabLin
                 For Each m As Object In CType(sender, ContextMenu).Items
                     ' Items without a tag are left untouched.
                     If Not m.tag Is Nothing Then
-                        Select Case m.tag.ObjetoNothingAVacio
+                        Select Case ObjetoNothingAVacio(m.tag)
                             Case "MI_ELIMINA"
                                 Dim tsgc1 As tsGridControl = CType(CType(sender, ContextMenu).PlacementTarget, tsGridControl)
                                 ' Delete needs PermitirEliminar and a Modificable mode that
@@ -309,7 +320,7 @@ Partial Public Class ApCabLin
             Try
 
 
-                Dim uc = CType(CType(e.Item, DocumentPanel).Content, ucVisualizadorInformesa)
+                Dim uc = CType(CType(e.Item, DocumentPanel).Content, ucVisualizadorInformes)
                 Dim pm = CType(uc.Visualizador.Model, tsXtraReportPreviewModel)
 
                 pm.Report.Dispose()

@@ -75,7 +75,7 @@ Partial Public Class ApCabLin
     Public Property Lineas() As New List(Of tsGridControl)  'Lista de grids (unos visibles otros porque contiene las cabeceras de los grids visibles) que por tanto se cargan con el enlace de datos codeprovider
     Public Property ObjetosSeleccionables() As New List(Of ObjetoSeleccionable)  'Lista de objetos que pueden ser seleccionados o desplazados (grid, subgrid...)
     Public Property ObjetoActual() As Object    'Control que tiene el foco actualmente
-    Public Property ContenedorCL() As g  'Contenedor en el que está el control objetoActual
+    Public Property ContenedorCL() As ContenedorCabLin  'Contenedor en el que está el control objetoActual
     Public Property DataContext() As Object 'Clase de datos que se enlaza
     Public Property NombreTablaBase As String
     Public Property ErroresValidacion As ErroresValidacion  'Estados de los fields para ver si son correctos, usado para la validacion de campos

@@ -220,7 +220,7 @@ Public Class ApLineas
                         Dim TpDise As New DiseñoRejillas
                         ' The stored bytes are decoded as UTF-16 (Encoding.Unicode) before
                         ' deserializing.
-                        TpDise = Utilidades.deserializar(Encoding.Unicode.GetString(Ds), TpDise.GetType)
+                        TpDise = norbeno.Utilidades.deserializar(Encoding.Unicode.GetString(Ds), TpDise.GetType)
                         Dim Rj As List(Of tsGridControl) = Nothing
                         CType(sender, DependencyObject).ObtieneHijosDeTipo(Of tsGridControl)(Rj)
                         Dim Ind As Integer
@@ -241,7 +241,7 @@ Public Class ApLineas
                                 End If
                             Catch ex As Exception
                                 If DelegadoErrorNoControlado IsNot Nothing Then
-                                    DelegadoErrorNoControlado(Me, ex)
+                                    DelegadoErrorNoControlado.Invoke(Me, ex)
                                 End If
                                 DXMessageBox.Show(ex.Message, "Error btDiseño_Itemclick")
                             End Try
@@ -249,14 +249,14 @@ Public Class ApLineas
                     End If
                 Catch ex As Exception
                     If DelegadoErrorNoControlado IsNot Nothing Then
-                        DelegadoErrorNoControlado(Me, ex)
+                        DelegadoErrorNoControlado.Invoke(Me, ex)
                     End If
                     DXMessageBox.Show(ex.Message, "Error AbrirUclL - Diseño")
                 End Try
             End If
         Catch ex As Exception
             If DelegadoErrorNoControlado IsNot Nothing Then
-                DelegadoErrorNoControlado(Me, ex)
+                DelegadoErrorNoControlado.Invoke(Me, ex)
             End If
             DXMessageBox.Show(ex.Message, "Error AbrirUclL - Diseño")
         End Try
@@ -294,7 +294,7 @@ Public Class ApLineas
             End If
         Catch ex As Exception
             If DelegadoErrorNoControlado IsNot Nothing Then
-                DelegadoErrorNoControlado(Me, ex)
+                DelegadoErrorNoControlado.Invoke(Me, ex)
             End If
             DXMessageBox.Show(ex.Message, "Error Guardando")
         End Try
@@ -346,7 +346,7 @@ Public Class ApLineas
                 DXSplashScreen.Close()
             End If
             If DelegadoErrorNoControlado IsNot Nothing Then
-                DelegadoErrorNoControlado(Me, ex)
+                DelegadoErrorNoControlado.Invoke(Me, ex)
             End If
             DXMessageBox.Show(ex.Message, "Error Eliminando")
         End Try
@@ -451,11 +451,11 @@ Public Class ApLineas
             ' Rebinding may change the rows, so the previous selection is cleared.
             ElementosSeleccionados = New SelectionHelper(Of Integer)
             If dlgCargado IsNot Nothing Then
-                dlgCargado(Me)
+                dlgCargado.Invoke(Me)
             End If
         Catch ex As Exception
             If DelegadoErrorNoControlado IsNot Nothing Then
-                DelegadoErrorNoControlado(Me, ex)
+                DelegadoErrorNoControlado.Invoke(Me, ex)
             End If
             DXMessageBox.Show(ex.Message, "Error Refrescando")
         End Try

@@ -76,7 +76,7 @@ Public Class Configuracion
     Public Shared NuevosRapido As Boolean = True
     Public Shared BusquedaAcentosInsensitivo As Boolean = False
 End Class
-Public Class Comun
+Partial Public Class Comun
     ''' <summary>
     ''' Asks open document tabs to refresh. With a tag list, only the first panel in each
     ''' DocumentGroup whose Tag matches each listed tag is refreshed, at SystemIdle priority; with

@@ -316,7 +316,7 @@ Public Class ContenedorAplicacion
             Diseño.Rejillas.Add(dgGrid)
         Next
 
-        Dim xmlDiseño As String = Utilidades.Serializar(Diseño)
+        Dim xmlDiseño As String = norbeno.Utilidades.Serializar(Diseño)
         Dim byteDiseño As Byte() = System.Text.Encoding.Unicode.GetBytes(xmlDiseño)
 
         Return byteDiseño
@@ -335,7 +335,7 @@ Public Class ContenedorAplicacion
             Dim cont As Integer
             Try
                 Dim Diseño As New DiseñoRejillas
-                Diseño = Utilidades.deserializar(System.Text.Encoding.Unicode.GetString(_Aplicacion.DiseñoOriginal), Diseño.GetType)
+                Diseño = norbeno.Utilidades.deserializar(System.Text.Encoding.Unicode.GetString(_Aplicacion.DiseñoOriginal), Diseño.GetType)
 
                 For Each tGrid As tsGridControl In _Aplicacion.Lineas
                     cont = cont + 1
@@ -393,7 +393,7 @@ Public Class ContenedorAplicacion
         If Not (Diseño Is Nothing) Then
             Dim Dec As New DiseñoRejillas
 
-            Dec = Utilidades.deserializar(System.Text.Encoding.Unicode.GetString(Diseño), Dec.GetType)
+            Dec = norbeno.Utilidades.deserializar(System.Text.Encoding.Unicode.GetString(Diseño), Dec.GetType)
 
             Dim lstGrids As List(Of tsGridControl) = Nothing
             ' This walks this control's own visual tree instead of Lineas, so the list also holds
@@ -455,8 +455,8 @@ Public Class ContenedorAplicacion
 
         ' The capture is written to a new random .jpg file and opened with the program associated
         ' with that extension. The file is left on disk.
-        Dim NombreFichero As String = Utilidades.ObtieneFicheroAleatorio("jpg")
-        Dim Contenido As Byte() = ObtieneImagen(_Aplicacion, 1, 100)
+        Dim NombreFichero As String = norbeno.Utilidades.ObtieneFicheroAleatorio("jpg")
+        Dim Contenido As Byte() = modExtensiones.ObtieneImagen(_Aplicacion, 1, 100)
         IO.File.WriteAllBytes(NombreFichero, Contenido)
         Process.Start(NombreFichero)
 

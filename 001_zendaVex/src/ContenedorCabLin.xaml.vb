@@ -231,7 +231,7 @@ Public Class ContenedorCabLin
 
     Private Sub btAyuda_ItemClick(sender As Object, e As ItemClickEventArgs)
         ' Help is looked up by the full type name of the hosted user control.
-        Aplicacion.DelegadoAyuda(Aplicacion.uc.GetType.ToString)
+        Aplicacion.DelegadoAyuda.Invoke(Aplicacion.uc.GetType.ToString)
 
     End Sub
 
@@ -243,10 +243,10 @@ Public Class ContenedorCabLin
         Try
 
             Dim Diseño As Byte() = ObtieneDiseñoActual()
-            Aplicacion.DelegadoDiseño(Aplicacion.bdEntidad, OperacionDiseñoEnum.GUARDAR, Aplicacion.uc.GetType.ToString, _DescripcionDiseño, _TodosUsuariosDiseño, Diseño)
+            Aplicacion.DelegadoDiseño.Invoke(Aplicacion.bdEntidad, OperacionDiseñoEnum.GUARDAR, Aplicacion.uc.GetType.ToString, _DescripcionDiseño, _TodosUsuariosDiseño, Diseño)
 
         Catch ex As Exception
-            If Aplicacion.DelegadoErrorNoControlado IsNot Nothing Then Aplicacion.DelegadoErrorNoControlado(Aplicacion, ex)
+            If Aplicacion.DelegadoErrorNoControlado IsNot Nothing Then Aplicacion.DelegadoErrorNoControlado.Invoke(Aplicacion, ex)
 
         End Try
 
@@ -276,7 +276,7 @@ Public Class ContenedorCabLin
 
         Next
 
-        Dim xs As String = Utilidades.Serializar(x)
+        Dim xs As String = norbeno.Utilidades.Serializar(x)
         ' Layouts are stored as UTF-16 text, so readers must decode them with Encoding.Unicode.
         Dim Diseño As Byte() = System.Text.Encoding.Unicode.GetBytes(xs)
         Return Diseño
@@ -290,7 +290,7 @@ Public Class ContenedorCabLin
 
                 Dim x As New DiseñoRejillas
                 ' The decoding must use the same encoding as ObtieneDiseñoActual.
-                x = DirectCast(Utilidades.deserializar(System.Text.Encoding.Unicode.GetString(Aplicacion.DiseñoOriginal), x.GetType), DiseñoRejillas)
+                x = DirectCast(norbeno.Utilidades.deserializar(System.Text.Encoding.Unicode.GetString(Aplicacion.DiseñoOriginal), x.GetType), DiseñoRejillas)
                 Dim i As Integer
                 For Each rejilla As tsGridControl In Aplicacion.Lineas
                     i = i + 1
@@ -306,20 +306,20 @@ Public Class ContenedorCabLin
                         End If
 
                     Catch ex As Exception
-                        If Aplicacion.DelegadoErrorNoControlado IsNot Nothing Then Aplicacion.DelegadoErrorNoControlado(Aplicacion, ex)
+                        If Aplicacion.DelegadoErrorNoControlado IsNot Nothing Then Aplicacion.DelegadoErrorNoControlado.Invoke(Aplicacion, ex)
                     End Try
 
 
                 Next
 
-                Dim xs As String = Utilidades.Serializar(x)
+                Dim xs As String = norbeno.Utilidades.Serializar(x)
                 Dim Diseño As Byte() = System.Text.Encoding.Unicode.GetBytes(xs)
 
                 ' The original layout is re-serialized and sent with RESTAURAR_ORIGINAL.
-                Aplicacion.DelegadoDiseño(Aplicacion.bdEntidad, OperacionDiseñoEnum.RESTAURAR_ORIGINAL, Aplicacion.uc.GetType.ToString, _DescripcionDiseño, _TodosUsuariosDiseño, Diseño)
+                Aplicacion.DelegadoDiseño.Invoke(Aplicacion.bdEntidad, OperacionDiseñoEnum.RESTAURAR_ORIGINAL, Aplicacion.uc.GetType.ToString, _DescripcionDiseño, _TodosUsuariosDiseño, Diseño)
 
             Catch ex As Exception
-                If Aplicacion.DelegadoErrorNoControlado IsNot Nothing Then Aplicacion.DelegadoErrorNoControlado(Aplicacion, ex)
+                If Aplicacion.DelegadoErrorNoControlado IsNot Nothing Then Aplicacion.DelegadoErrorNoControlado.Invoke(Aplicacion, ex)
 
             End Try
         End If
@@ -330,9 +330,9 @@ Public Class ContenedorCabLin
 
         Try
             Dim Diseño As Byte() = ObtieneDiseñoActual()
-            Aplicacion.DelegadoDiseño(Aplicacion.bdEntidad, OperacionDiseñoEnum.GUARDAR_COMO, Aplicacion.uc.GetType.ToString, _DescripcionDiseño, _TodosUsuariosDiseño, Diseño)
+            Aplicacion.DelegadoDiseño.Invoke(Aplicacion.bdEntidad, OperacionDiseñoEnum.GUARDAR_COMO, Aplicacion.uc.GetType.ToString, _DescripcionDiseño, _TodosUsuariosDiseño, Diseño)
         Catch ex As Exception
-            If Aplicacion.DelegadoErrorNoControlado IsNot Nothing Then Aplicacion.DelegadoErrorNoControlado(Aplicacion, ex)
+            If Aplicacion.DelegadoErrorNoControlado IsNot Nothing Then Aplicacion.DelegadoErrorNoControlado.Invoke(Aplicacion, ex)
             DevExpress.Xpf.Core.DXMessageBox.Show(ex.Message, "Error btDiseñoComo_Itemclick")
         End Try
 
@@ -346,12 +346,12 @@ Public Class ContenedorCabLin
 
         If Diseño IsNot Nothing Then
             Dim x As New DiseñoRejillas
-            x = DirectCast(Utilidades.deserializar(System.Text.Encoding.Unicode.GetString(Diseño), x.GetType), DiseñoRejillas)
+            x = DirectCast(norbeno.Utilidades.deserializar(System.Text.Encoding.Unicode.GetString(Diseño), x.GetType), DiseñoRejillas)
             Dim i As Integer
             Dim lst As List(Of tsGridControl) = Nothing
             ' Grids come from this container's element tree rather than Aplicacion.Lineas, so
             ' unnamed grids are numbered in tree order.
-            ObtieneHijosDeTipo(Me, lst)
+            modExtensiones.ObtieneHijosDeTipo(Me, lst)
 
             For Each rejilla As tsGridControl In lst
                 i = i + 1
@@ -365,7 +365,7 @@ Public Class ContenedorCabLin
                     End If
 
                 Catch ex As Exception
-                    If Aplicacion.DelegadoErrorNoControlado IsNot Nothing Then Aplicacion.DelegadoErrorNoControlado(Aplicacion, ex)
+                    If Aplicacion.DelegadoErrorNoControlado IsNot Nothing Then Aplicacion.DelegadoErrorNoControlado.Invoke(Aplicacion, ex)
                     DevExpress.Xpf.Core.DXMessageBox.Show(ex.Message, "Error btDiseñoGuardado_Itemclick")
                 End Try
 
@@ -378,10 +378,10 @@ Public Class ContenedorCabLin
 
     Private Sub BtCapturar_ItemClick(sender As Object, e As ItemClickEventArgs)
 
-        Dim fichero As String = Utilidades.ObtieneFicheroAleatorio("jpg")
+        Dim fichero As String = norbeno.Utilidades.ObtieneFicheroAleatorio("jpg")
         ' The capture is written to a new random .jpg file and opened with the program associated
         ' with that type.
-        IO.File.WriteAllBytes(fichero, ObtieneImagen(Aplicacion.uc, 1D, 100))
+        IO.File.WriteAllBytes(fichero, modExtensiones.ObtieneImagen(Aplicacion.uc, 1D, 100))
         System.Diagnostics.Process.Start(fichero)
 
     End Sub

@@ -311,7 +311,7 @@ Partial Public Class ContenedorLineas
         Dim i As Integer
 
         Dim lcr As List(Of tsGridControl) = Nothing
-        ObtieneHijosDeTipo(Me.ApLineas, lcr)
+        modExtensiones.ObtieneHijosDeTipo(Me.ApLineas, lcr)
 
         For Each rejilla In lcr
             i += 1
@@ -342,7 +342,7 @@ Partial Public Class ContenedorLineas
             Dim i As Integer
 
             Dim lcr As List(Of tsGridControl) = Nothing
-            ObtieneHijosDeTipo(Me.ApLineas, lcr)
+            modExtensiones.ObtieneHijosDeTipo(Me.ApLineas, lcr)
 
             For Each rejilla In lcr
                 i += 1
@@ -398,7 +398,7 @@ Partial Public Class ContenedorLineas
 
             Dim i As Integer
             Dim lcr As List(Of tsGridControl) = Nothing
-            ObtieneHijosDeTipo(Me, lcr)
+            modExtensiones.ObtieneHijosDeTipo(Me, lcr)
 
             For Each rejilla In lcr
                 i += 1

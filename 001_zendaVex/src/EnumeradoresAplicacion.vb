@@ -58,6 +58,7 @@ Public Enum EstadosAplicacion
     Nuevo
     ModificandoRegistro
     AplicacionSinIndice
+    Consultando
     ''' <summary>
     ''' Cancelado is pinned to 100, so states added above it keep numbering from 4 and never
     ''' collide with it.
@@ -66,13 +67,14 @@ Public Enum EstadosAplicacion
 End Enum
 
 ''' <summary>
-''' Members and values match the first four of EstadosAplicacion, but there is no Cancelado.
+''' Members and values match the first five of EstadosAplicacion, but there is no Cancelado.
 ''' </summary>
 Public Enum EstadosCablin
     SinDatos
     Nuevo
     ModificandoRegistro
     AplicacionSinIndice
+    Consultando
 End Enum
 
 Public Enum TiposModificacion

@@ -11,7 +11,7 @@ Public Class VentanaErr
     ''' Must be set before the window is shown, because RellenaDatos reads errors and position from
     ''' it.
     ''' </summary>
-    Friend propietario As g
+    Friend propietario As ContenedorCabLin
     Public Sub New()
         InitializeComponent()
 

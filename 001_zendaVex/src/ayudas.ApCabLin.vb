@@ -141,9 +141,9 @@ Partial Public Class ApCabLin
                         Dim pasw As String = dcn.BasesDatos(NumeroBD).Password
                         bd = New MySqlConnection(GeneraConnectionStringMySQL(dcn.BasesDatos(NumeroBD).Servidor, dcn.BasesDatos(NumeroBD).DataBase, dcn.BasesDatos(NumeroBD).Usuario, pasw, dcn.BasesDatos(NumeroBD).Puerto, dcn.BasesDatos(NumeroBD).SegundosTimeout, dcn.BasesDatos(NumeroBD).Pooling, dcn.BasesDatos(NumeroBD).SSL, dcn.BasesDatos(NumeroBD).FicheroCertificado, dcn.BasesDatos(NumeroBD).PasswordCertificado))
                     Case TipoBD.LocalDB
-                        bd = New Data.SqlClient.SqlConnection(GeneraConnectionStringLocalDB(dcn.BasesDatos(NumeroBD).Servidor, dcn.BasesDatos(NumeroBD).DataBase))
+                        bd = New System.Data.SqlClient.SqlConnection(GeneraConnectionStringLocalDB(dcn.BasesDatos(NumeroBD).Servidor, dcn.BasesDatos(NumeroBD).DataBase))
                     Case TipoBD.SQLServer
-                        bd = New Data.SqlClient.SqlConnection(GeneraConnectionStringSQLServer(dcn.BasesDatos(NumeroBD).Servidor, dcn.BasesDatos(NumeroBD).DataBase, dcn.BasesDatos(NumeroBD).Usuario, dcn.BasesDatos(NumeroBD).Password, dcn.BasesDatos(NumeroBD).Puerto))
+                        bd = New System.Data.SqlClient.SqlConnection(GeneraConnectionStringSQLServer(dcn.BasesDatos(NumeroBD).Servidor, dcn.BasesDatos(NumeroBD).DataBase, dcn.BasesDatos(NumeroBD).Usuario, dcn.BasesDatos(NumeroBD).Password, dcn.BasesDatos(NumeroBD).Puerto))
                     Case TipoBD.Oracle
                         bd = New OracleConnection(GeneraConnectionStringOracle(dcn.BasesDatos(NumeroBD).Servidor, dcn.BasesDatos(NumeroBD).DataBase, dcn.BasesDatos(NumeroBD).Usuario, dcn.BasesDatos(NumeroBD).Password, dcn.BasesDatos(NumeroBD).Puerto, dcn.BasesDatos(NumeroBD).SegundosTimeout, dcn.BasesDatos(NumeroBD).Pooling, dcn.BasesDatos(NumeroBD).SSL, dcn.BasesDatos(NumeroBD).FicheroCertificado, dcn.BasesDatos(NumeroBD).PasswordCertificado))
                     Case Else
@@ -244,11 +244,11 @@ Partial Public Class ApCabLin
                         micon.Parameters.AddWithValue("Campo", valor)
                         micon.Parameters.AddWithValue("Indice", DataContext.entitykey.entitykeyvalues(0).value)
                     End If
-                    Dim myr As MySqlDataReader = micon.ExecuteReader(Data.CommandBehavior.SequentialAccess)
+                    Dim myr As MySqlDataReader = micon.ExecuteReader(System.Data.CommandBehavior.SequentialAccess)
                     ' True means no row holds the value, so the value is unique.
                     Return myr.HasRows = False
-                Case GetType(Data.SqlClient.SqlConnection)
-                    Dim micon As New Data.SqlClient.SqlCommand
+                Case GetType(System.Data.SqlClient.SqlConnection)
+                    Dim micon As New System.Data.SqlClient.SqlCommand
                     micon = bd.CreateCommand
                     ' For SQL Server and Oracle, only the Nuevo state skips the key. In every
                     ' other state DataContext.entitykey must be set before this call.
@@ -260,7 +260,7 @@ Partial Public Class ApCabLin
                         micon.Parameters.AddWithValue("Campo", valor)
                         micon.Parameters.AddWithValue("Indice", DataContext.entitykey.entitykeyvalues(0).value)
                     End If
-                    Dim myr As Data.SqlClient.SqlDataReader = micon.ExecuteReader(Data.CommandBehavior.SequentialAccess)
+                    Dim myr As System.Data.SqlClient.SqlDataReader = micon.ExecuteReader(System.Data.CommandBehavior.SequentialAccess)
                     Return myr.HasRows = False
                 Case GetType(OracleConnection)
                     Dim micon As New OracleCommand
@@ -274,7 +274,7 @@ Partial Public Class ApCabLin
                         micon.Parameters.Add("Campo", valor)
                         micon.Parameters.Add("Indice", DataContext.entitykey.entitykeyvalues(0).value)
                     End If
-                    Dim myr As OracleDataReader = micon.ExecuteReader(Data.CommandBehavior.SequentialAccess)
+                    Dim myr As OracleDataReader = micon.ExecuteReader(System.Data.CommandBehavior.SequentialAccess)
                     Return myr.HasRows = False
                 Case Else
                     Throw New Exception("Tipo de BD no soportado")
@@ -305,12 +305,12 @@ Partial Public Class ApCabLin
             ' SinDatos while loading. The final state is chosen only after the data context and
             ' auxiliary sources are set.
             Apcl.Estado = EstadosCablin.SinDatos
-            Dim gr As g
-            gr = New g(Apcl, Aplicacion, Nothing)
+            Dim gr As ContenedorCabLin
+            gr = New ContenedorCabLin(Apcl, Aplicacion, Nothing)
             gr.btAyuda.IsVisible = FuncionAyuda IsNot Nothing
             gr.MenuDiseño.IsVisible = FuncionDiseño IsNot Nothing
             ' The messages panel of the container is wired before any data is loaded.
-            Apcl.ErroresValidacion = New Utils.ErroresValidacion(gr.lpMensajes)
+            Apcl.ErroresValidacion = New ErroresValidacion(gr.lpMensajes)
             Apcl.EstableceDataContext(ValorCampoIndice, False)
             Apcl.EstableceOrigenDatosAuxiliares(False)
             Dim ur As UserControl = CType(Aplicacion, UserControl)

@@ -256,7 +256,7 @@ Partial Public MustInherit Class tsUserControl
         End Try
     End Function
 #End Region
-    Public ReadOnly Property ContenedorAplicacion As f
+    Public ReadOnly Property ContenedorAplicacion As ContenedorAplicacion
         Get
             Return _ContenedorAplicacion
         End Get

@@ -323,7 +323,7 @@ Partial Public MustInherit Class tsUserControl
         End Try
     End Sub
     ''' <summary>
-    ''' Releases the record lock when a tab holding an f container closes. Exceptions are swallowed,
+    ''' Releases the record lock when a tab holding a ContenedorAplicacion closes. Exceptions are swallowed,
     ''' so a failure here never stops the tab from closing.
     ''' </summary>
     Private Shared dmConCerrandoDocitem As DockLayoutManager
@@ -345,9 +345,9 @@ Partial Public MustInherit Class tsUserControl
             If e.Item.GetType Is GetType(DevExpress.Xpf.Docking.DocumentPanel) Then
                 Dim docitem As DocumentPanel = CType(e.Item, DocumentPanel)
 
-                If docitem.Content.GetType Is GetType(zendaVex.f) Then
+                If docitem.Content.GetType Is GetType(zendaVex.ContenedorAplicacion) Then
 
-                    Dim at As f = CType(docitem.Content, zendaVex.f)
+                    Dim at As ContenedorAplicacion = CType(docitem.Content, zendaVex.ContenedorAplicacion)
                     Dim uc As tsUserControl = at._Aplicacion
                     If uc.BloqueoActivo IsNot Nothing Then
                         ' The lock delegate is called with False only when this screen actually
@@ -374,7 +374,7 @@ Partial Public MustInherit Class tsUserControl
             _DelegadoBloqueo = FuncionBloqueo
             Me.OtrosParametros = OtrosParametros
             RaiseEvent OtrosParametrosEstablecido()
-            _ContenedorAplicacion = New f(Me)
+            _ContenedorAplicacion = New ContenedorAplicacion(Me)
             RaiseEvent ContenedorAplicacionEstablecido()
             DelegadoAyuda = FuncionAyuda
             If DelegadoAyuda Is Nothing Then _ContenedorAplicacion.btAyuda.IsVisible = False
@@ -430,7 +430,7 @@ Partial Public MustInherit Class tsUserControl
                         ''********************************************************************
                         'Nos traemos el diseño
                         '********************************************************************
-                        bDiseño = DelegadoDiseño.Invoke(Contexto, OperacionDiseñoEnum.ObtieneDiseño, Me.GetType.ToString, "", True, Nothing)
+                        bDiseño = DelegadoDiseño.Invoke(Contexto, OperacionDiseñoEnum.ABRIR, Me.GetType.ToString, "", True, Nothing)
                         'carga del layout
                         If Not bDiseño Is Nothing Then
                             Dim oDiseño As New DiseñoRejillas
@@ -451,9 +451,9 @@ Partial Public MustInherit Class tsUserControl
                                 If g.Name = "" Then g.Name = "tsRejilla-" & idGrid.ToString
                                 '*************************************************************
                                 Try
-                                    If oDiseño.Rejillas.Any(Function(Rejilla) Rejilla.ID = g.Name) Then
+                                    If oDiseño.Rejillas.Any(Function(Rejilla) Rejilla.Nombre = g.Name) Then
                                         Dim dsRejilla As DiseñoRejilla
-                                        dsRejilla = oDiseño.Rejillas.Where(Function(Rejilla) Rejilla.ID = g.Name).First
+                                        dsRejilla = oDiseño.Rejillas.Where(Function(Rejilla) Rejilla.Nombre = g.Name).First
 
                                         g.RestoreLayoutFromStream(New IO.MemoryStream(dsRejilla.Diseño))
                                     End If

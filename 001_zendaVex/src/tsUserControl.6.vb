@@ -251,8 +251,8 @@ Partial Public MustInherit Class tsUserControl
         Dim tv As TableView = tsgc.View
         ' Only a context whose direct base type is ObjectContext takes this path; anything else is
         ' treated as a DbContext.
-        If Me.Contexto.GetType.BaseType Is GetType(Data.Objects.ObjectContext) Then
-            Dim oc As Data.Objects.ObjectContext = CType(Me.Contexto, Data.Objects.ObjectContext)
+        If Me.Contexto.GetType.BaseType Is GetType(System.Data.Objects.ObjectContext) Then
+            Dim oc As System.Data.Objects.ObjectContext = CType(Me.Contexto, System.Data.Objects.ObjectContext)
             Try
                 ' A True result from LanzaAntesEliminar cancels the deletion.
                 If tsgc.LanzaAntesEliminar(tsgc) = True Then
@@ -313,7 +313,7 @@ Partial Public MustInherit Class tsUserControl
     Private Sub EliminaLineaDbContext(ByVal tsgc As tsGridControl)
         ' The set is taken for the base type of the item's runtime type, so the item must be a
         ' direct subclass of the mapped entity, as EF proxies are.
-        CType(Contexto, Data.Entity.DbContext).Set(tsgc.CurrentItem.GetType.BaseType).Remove(tsgc.CurrentItem)
+        CType(Contexto, System.Data.Entity.DbContext).Set(tsgc.CurrentItem.GetType.BaseType).Remove(tsgc.CurrentItem)
     End Sub
     Public Sub Eliminar(sender As Object, e As DevExpress.Xpf.Bars.ItemClickEventArgs)
         Try
@@ -334,9 +334,9 @@ Partial Public MustInherit Class tsUserControl
                     If QuitarCheck = True OrElse DXMessageBox.Show("¿Está seguro de querer eliminar los registros seleccionados?", "Atención", Windows.MessageBoxButton.YesNo) = MessageBoxResult.Yes Then
                         Try
                             If QuitarCheck = False Then
-                                Dim InterfaceOC As Data.Objects.ObjectContext = CType(Me.Contexto, Data.Objects.ObjectContext)
+                                Dim InterfaceOC As System.Data.Objects.ObjectContext = CType(Me.Contexto, System.Data.Objects.ObjectContext)
                                 For Each Elemento In Me.GridSeleccion.ElementosSeleccionados
-                                    CType(Me.Contexto, Data.Objects.ObjectContext).DeleteObject(Elemento)
+                                    CType(Me.Contexto, System.Data.Objects.ObjectContext).DeleteObject(Elemento)
                                 Next
                                 ' Contexts implementing ItsObjectContext save through
                                 ' GuardarCambios; all others through SaveChanges.
@@ -357,8 +357,8 @@ Partial Public MustInherit Class tsUserControl
             Else
                 If Cancelar = False AndAlso Me.Estado = EstadosAplicacion.ModificandoRegistro Then
                     If QuitarCheck = True OrElse DXMessageBox.Show("¿Está seguro de querer eliminar el registro?", "Atención", Windows.MessageBoxButton.YesNo) = MessageBoxResult.Yes Then
-                        If QuitarCheck = False AndAlso Me.Contexto.GetType.BaseType Is GetType(Data.Objects.ObjectContext) Then
-                            Dim InterfaceOC As Data.Objects.ObjectContext = CType(Me.Contexto, Data.Objects.ObjectContext)
+                        If QuitarCheck = False AndAlso Me.Contexto.GetType.BaseType Is GetType(System.Data.Objects.ObjectContext) Then
+                            Dim InterfaceOC As System.Data.Objects.ObjectContext = CType(Me.Contexto, System.Data.Objects.ObjectContext)
 
                             InterfaceOC.DeleteObject(Me.DataContext)
                             If InterfaceOC.GetType.GetInterfaces.Contains(GetType(ItsObjectContext)) Then
@@ -370,7 +370,7 @@ Partial Public MustInherit Class tsUserControl
                         RaiseEvent DespuesEliminar(sender)
                         ' Other open applications are refreshed only in SoloDespuesGuardar mode
                         ' and with an ObjectContext.
-                        If Configuracion.ModoEventosContextoSavingChanges = ModoContextoSavingChangesEnum.SoloDespuesGuardar AndAlso Me.Contexto.GetType.BaseType Is GetType(Data.Objects.ObjectContext) Then
+                        If Configuracion.ModoEventosContextoSavingChanges = ModoContextoSavingChangesEnum.SoloDespuesGuardar AndAlso Me.Contexto.GetType.BaseType Is GetType(System.Data.Objects.ObjectContext) Then
                             If Me.GrupoDocumentos IsNot Nothing Then Comun.RefrescaAplicaciones(Me.GrupoDocumentos.Parent, Nothing, Me.docpanel.Tag)
                         End If
                         ' Validation is off while the screen reloads, so loading the next record

@@ -98,7 +98,7 @@ Partial Public MustInherit Class tsUserControl
                 System.Diagnostics.Process.Start(saveFileDialog1.FileName)
             End If
         Catch ex As Exception
-            If DelegadoErrorNoControlado IsNot Nothing Then DelegadoErrorNoControlado(Me, ex)
+            If DelegadoErrorNoControlado IsNot Nothing Then DelegadoErrorNoControlado.Invoke(Me, ex)
 
 
             DevExpress.Xpf.Core.DXMessageBox.Show(ex.Message, "Error")
@@ -163,7 +163,7 @@ Partial Public MustInherit Class tsUserControl
                 nuevopanel.ClosingBehavior = DevExpress.Xpf.Docking.ClosingBehavior.ImmediatelyRemove
 
                 GrupoDocumentos.Add(nuevopanel)
-                Me.ApCabLin.dm.DockController.Activate(nuevopanel)
+                ApCabLin.dm.DockController.Activate(nuevopanel)
 
 
             Catch ex As Exception
@@ -322,7 +322,7 @@ Partial Public MustInherit Class tsUserControl
                 EstableceTitulo()
                 If docpanel IsNot Nothing Then docpanel.Tag = idRegistroAplicacionActual
             Catch ex As Exception
-                If DelegadoErrorNoControlado IsNot Nothing Then DelegadoErrorNoControlado(Me, ex)
+                If DelegadoErrorNoControlado IsNot Nothing Then DelegadoErrorNoControlado.Invoke(Me, ex)
                 cancelar = True
                 ' Joins the messages of the whole InnerException chain, for example "A -- B -- C",
                 ' so that inner causes reach the error list.

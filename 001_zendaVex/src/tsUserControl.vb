@@ -1,7 +1,7 @@
 Partial Public MustInherit Class tsUserControl
     Inherits System.Windows.Controls.UserControl
 
-    Private _ContenedorAplicacion As f
+    Private _ContenedorAplicacion As ContenedorAplicacion
 
     Friend DiseñoOriginal() As Byte
 
