@@ -109,21 +109,21 @@ Partial Public Class ApCabLin
                         Dim ObjetoSeleccionado As Object = ObjetosSeleccionables(0).Objeto
 
                         Me.DocPanel.Caption = Me.ContenedorCL.Aplicacion.Titulo & ". " & IApCL.ObtieneTituloPestaña()
-                        ' An "idap=" entry in OtrosParametros names the tab directly. Otherwise
-                        ' the tag is the control type plus the index value, e.g. type UcClientes
-                        ' with index 42 gives "UcClientes.42". SQL Server looks up the upper-cased
-                        ' property name, while other database types use CampoIndice as given.
+                        ' The tag is the tab name plus the index value, as AbrirUcCL looks it up:
+                        ' an "idap=" entry in OtrosParametros names the tab, otherwise the control
+                        ' type does, e.g. type UcClientes with index 42 gives "UcClientes.42". SQL
+                        ' Server looks up the upper-cased property name, while other database types
+                        ' use CampoIndice as given.
                         If OtrosParametros.ToLower.Contains("idap=") Then
                             NombreFormulario = Rutinas.Ttagi(OtrosParametros.ToLower, "idap")
-                            Me.DocPanel.Tag = NombreFormulario
                         Else
                             NombreFormulario = uc.GetType.Name
-                            'mal en oracle y en mysql
-                            If dcn.BasesDatos(Me.NumeroBD).Tipo = norbeno.Enumeraciones.TipoBD.SqlServer Then
-                                Me.DocPanel.Tag = NombreFormulario & "." & DataContext.GetType.GetProperty(Me.IApCL.CampoIndice.ToUpper).GetValue(DataContext, Nothing)
-                            Else
-                                Me.DocPanel.Tag = NombreFormulario & "." & DataContext.GetType.GetProperty(Me.IApCL.CampoIndice).GetValue(DataContext, Nothing)
-                            End If
+                        End If
+                        'mal en oracle y en mysql
+                        If dcn.BasesDatos(Me.NumeroBD).Tipo = norbeno.Enumeraciones.TipoBD.SqlServer Then
+                            Me.DocPanel.Tag = NombreFormulario & "." & DataContext.GetType.GetProperty(Me.IApCL.CampoIndice.ToUpper).GetValue(DataContext, Nothing)
+                        Else
+                            Me.DocPanel.Tag = NombreFormulario & "." & DataContext.GetType.GetProperty(Me.IApCL.CampoIndice).GetValue(DataContext, Nothing)
                         End If
 
                         ' A forced switch, as Guardar does after a save, leaves focus where it is
@@ -424,7 +424,7 @@ Partial Public Class ApCabLin
                         ' tab's tag is passed along.
                         If Configuracion.ModoEventosContextoSavingChanges = ModoContextoSavingChangesEnum.SoloDespuesGuardar Then
                             If Me.bdEntidad IsNot Nothing Then
-                                If DeshabilitarRefrescarOtrasPestañas = False Then
+                                If DeshabilitarRefrescarOtrasPestañas = False AndAlso GrupoDocumentos IsNot Nothing Then
                                     Comun.RefrescaAplicaciones(GrupoDocumentos.Parent, Nothing, DocPanel.Tag)
                                 End If
                             End If

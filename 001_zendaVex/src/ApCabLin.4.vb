@@ -397,7 +397,7 @@ Partial Public Class ApCabLin
                     ' Other tabs are refreshed only in the SoloDespuesGuardar mode, and not when
                     ' DeshabilitarRefrescarOtrasPestañas is set.
                     If Configuracion.ModoEventosContextoSavingChanges = ModoContextoSavingChangesEnum.SoloDespuesGuardar AndAlso bdEntidad IsNot Nothing Then
-                        If Not DeshabilitarRefrescarOtrasPestañas Then
+                        If Not DeshabilitarRefrescarOtrasPestañas AndAlso GrupoDocumentos IsNot Nothing Then
                             Comun.RefrescaAplicaciones(GrupoDocumentos.Parent, Nothing, CStr(DocPanel.Tag))
                         End If
                     End If
@@ -414,7 +414,7 @@ Partial Public Class ApCabLin
                     Else
                         LanzaDespuesEliminar(sender)
                         If Configuracion.ModoEventosContextoSavingChanges = ModoContextoSavingChangesEnum.SoloDespuesGuardar AndAlso bdEntidad IsNot Nothing Then
-                            If Not DeshabilitarRefrescarOtrasPestañas Then
+                            If Not DeshabilitarRefrescarOtrasPestañas AndAlso GrupoDocumentos IsNot Nothing Then
                                 Comun.RefrescaAplicaciones(GrupoDocumentos.Parent, Nothing, CStr(DocPanel.Tag))
                             End If
                         End If

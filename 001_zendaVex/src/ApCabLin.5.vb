@@ -36,12 +36,12 @@ Partial Public Class ApCabLin
             If ValorCampoIndice Is Nothing Then
 
                 ' With no index value and a non-empty CampoIndice, this is a new record.
-                ' SoloUnNuevo reuses the tab tagged with the type name, which allows only one
-                ' new-record tab per type.
+                ' SoloUnNuevo reuses the tab tagged "<type>.<title>.NUEVO", as CambiarEstado tags a
+                ' new record, which allows only one new-record tab per type.
                 If Aplicacion.CampoIndice <> "" Then
                     If SoloUnNuevo = True Then
                         If Configuracion.MostrarBotonCerrarEnPestaña Then DocumentGroup.ClosePageButtonShowMode = ClosePageButtonShowMode.InAllTabPageHeaders
-                        Dim Existe = (From item In DocumentGroup.Items Where TypeOf item Is DocumentPanel AndAlso item.Tag = Aplicacion.GetType.Name).ToList
+                        Dim Existe = (From item In DocumentGroup.Items Where TypeOf item Is DocumentPanel AndAlso item.Tag = Aplicacion.GetType.Name & "." & Aplicacion.Titulo & ".NUEVO").ToList
                         If Existe.Count > 0 Then
                             pan = DirectCast(Existe.First, DocumentPanel)
                             nuevo = False
@@ -156,6 +156,7 @@ Partial Public Class ApCabLin
             End If
             If ApCL IsNot Nothing Then
                 ApCL.uc.Dispatcher.BeginInvoke(New Action(Sub()
+                                                              ApCL.ValidarControles = True
                                                           End Sub), System.Windows.Threading.DispatcherPriority.ContextIdle)
             End If
 

@@ -499,7 +499,7 @@ Public Class ContenedorAplicacion
                         gridPrincipal.Columns.Add(tsGridCol)
                     Next
                     gridPrincipal.ItemsSource = _Aplicacion.Contexto
-                    gridPrincipal.View.ExportToXlsx(mStream)
+                    If excelDocumentFormat = DocumentFormat.Xls Then gridPrincipal.View.ExportToXls(mStream) Else gridPrincipal.View.ExportToXlsx(mStream)
                     memoryStreams.Add(mStream)
                 End If
                 ' Export the data into the MemoryStream.

@@ -421,7 +421,9 @@ Public Class ContenedorCabLin
             ' The header stream is always the first entry, so sheet 0 is the header and each later
             ' sheet c is built from Lineas(c - 1).
             Dim m As MemoryStream = New MemoryStream
-            rejCabecera.View.ExportToXlsx(m)
+            ' The header takes the format of the chosen file, as the lines below do.
+            formato = If(Path.GetExtension(sfd.FileName).ToLower = ".xls", DocumentFormat.Xls, DocumentFormat.Xlsx)
+            If formato = DocumentFormat.Xls Then rejCabecera.View.ExportToXls(m) Else rejCabecera.View.ExportToXlsx(m)
             lstMS.Add(m)
 
             For Each rs As tsGridControl In Aplicacion.Lineas

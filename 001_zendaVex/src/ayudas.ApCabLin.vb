@@ -287,13 +287,14 @@ Partial Public Class ApCabLin
 #End Region
 
     ''' <summary>
-    ''' Opens the screen in its own window with no document panel or group. Returns Nothing when any
+    ''' Opens the screen in its own window, in no document group (its panel is never shown), so no
+    ''' other tab is refreshed after saving. Returns Nothing when any
     ''' step fails, after showing a message.
     ''' </summary>
     Public Shared Function AbrirUcCLVentana(Aplicacion As IApCabLin, dcfg As DatosConfiguracionCliente, dcn As DatosConexionCliente, NumeroBD As Integer, dsc As DatosSesionCliente, OtrosParametros As String, ValorCampoIndice As Object, Optional SoloUnNuevo As Boolean = True, Optional FuncionAyuda As Ayuda = Nothing, Optional FuncionDiseño As Diseño = Nothing, Optional FuncionErrorNoControlado As ErrorNoControlado = Nothing) As dxwGenerica
         Try
             Dim Apcl As ApCabLin = Nothing
-            Apcl = New ApCabLin(Aplicacion, Aplicacion, Nothing, dcfg, dcn, NumeroBD, dsc, OtrosParametros) With {.DelegadoAyuda = FuncionAyuda, .DelegadoDiseño = FuncionDiseño, .DelegadoErrorNoControlado = FuncionErrorNoControlado, .DocPanel = Nothing, .GrupoDocumentos = Nothing}
+            Apcl = New ApCabLin(Aplicacion, Aplicacion, Nothing, dcfg, dcn, NumeroBD, dsc, OtrosParametros) With {.DelegadoAyuda = FuncionAyuda, .DelegadoDiseño = FuncionDiseño, .DelegadoErrorNoControlado = FuncionErrorNoControlado, .GrupoDocumentos = Nothing}
             ' The ApCabLin is registered with the application before the title and permissions are
             ' read from it.
             Aplicacion.EstableceApCabLin(Apcl)

@@ -274,7 +274,7 @@ Partial Public MustInherit Class tsUserControl
         'y no un objeto que se rellena en el contexto de validation, tengo que eliminar todos los erroes de 
         'al desplegable.
         With ErroresValidacion
-            .LimpiarErrores("TSGC-" & tsgc.PropiedadesTS.NumeroObjeto.ToString & ":" & e.RowHandle.ToString)
+            .LimpiarErrores("TSGC-" & tsgc.PropiedadesTS.NumeroObjeto.ToString & ":" & e.RowHandle.ToString & ":")
             Dim Mensaje As String = ""
             For Each de In MensajesError
                 .AgregaError(New ErrorValidacion("TSGC-" & tsgc.PropiedadesTS.NumeroObjeto.ToString & ":" & e.RowHandle.ToString & ":" & de.Key, tsgc, de.Value, Nothing, DevExpress.XtraEditors.DXErrorProvider.ErrorType.Critical), e)
