@@ -57,14 +57,14 @@ Public Class SepaTests
     End Function
 
     <Fact>
-    Public Sub Fichero34_14_ImportesConPuntoEnCulturaEspañola()
+    Public Sub Fichero34_14_ImportesConPuntoYNombresSinEñesEnCulturaEspañola()
         Dim ordenante As New Ordenante With {.CIF = "B12345674", .SUFIJO = "000", .NOMBRE = "Ordenante", .PAIS = "ES",
                                              .IBAN = "ES9121000418450200051332", .BIC = "CAIXESBBXXX"}
         Dim cultura As CultureInfo = Thread.CurrentThread.CurrentCulture
         Using t As New CarpetaTemporal
             Try
                 Thread.CurrentThread.CurrentCulture = New CultureInfo("es-ES")
-                SEPA3414.Utilidades.GeneraXML(ordenante, New List(Of Beneficiario) From {Beneficiario("Uno", 1000.5), Beneficiario("Cero", 0), Beneficiario("Dos", 20)},
+                SEPA3414.Utilidades.GeneraXML(ordenante, New List(Of Beneficiario) From {Beneficiario("Uno", 1000.5), Beneficiario("Cero", 0), Beneficiario("José Núñez-PEÑA", 20)},
                                      t.Fichero("t.xml"), #2024-03-05 10:20:30#, #2024-03-06#)
             Finally
                 Thread.CurrentThread.CurrentCulture = cultura
@@ -77,10 +77,13 @@ Public Class SepaTests
             Assert.Equal("1020.50", cab.Element(Pain001 + "CtrlSum").Value)
             Assert.Equal({"1000.50", "20.00"}, x.Descendants(Pain001 + "InstdAmt").Select(Function(e) e.Value).ToArray)
             Assert.Equal(2, x.Descendants(Pain001 + "CdtTrfTxInf").Count)
+            Assert.Equal({"Uno", "Jose Nunez PENA"}, x.Descendants(Pain001 + "Cdtr").Select(Function(e) e.Element(Pain001 + "Nm").Value).ToArray)
 
-            Dim ex = Assert.Throws(Of Exception)(Sub() SEPA3414.Utilidades.GeneraXML(ordenante, New List(Of Beneficiario) From {Beneficiario("Uno", 1), Beneficiario("Malo", 2, "ES0021000418450200051332")},
+            Dim ex = Assert.Throws(Of Exception)(Sub() SEPA3414.Utilidades.GeneraXML(ordenante, New List(Of Beneficiario) From {Beneficiario("Uno", 1), Beneficiario("Malo", 2, "ES0021000418450200051332"),
+                                                                                                                               Beneficiario("Espacios", 3, "ES79 2100 0813 6101 2345 6789")},
                                                                                   t.Fichero("m.xml"), Now, Now))
             Assert.Contains("Malo Pago: P-Malo tiene un IBAN Incorrecto", ex.Message)
+            Assert.Contains("Espacios Pago: P-Espacios tiene un IBAN Incorrecto", ex.Message)
             Assert.DoesNotContain("Uno", ex.Message)
             Assert.False(File.Exists(t.Fichero("m.xml")))
         End Using
@@ -89,7 +92,7 @@ Public Class SepaTests
     <Fact>
     Public Sub Genericas_IdentificadorDeAcreedorEIBAN()
         Assert.Equal("ES11000B12345674", Genericas.CalcularIdentificadorSEPA("B12345674", "ES", "000"))
-        Assert.True(Genericas.IBANCorrecto("ES91 2100 0418 4502 0005 1332"))
+        Assert.False(Genericas.IBANCorrecto("ES91 2100 0418 4502 0005 1332"))
         Assert.True(Genericas.IBANCorrecto("GB82WEST12345698765432"))
         Assert.False(Genericas.IBANCorrecto("ES9121000418450200051333"))
         Assert.False(Genericas.IBANCorrecto(Nothing))

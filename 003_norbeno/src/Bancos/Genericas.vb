@@ -16,12 +16,12 @@ Public Class Genericas
 
     ''' <summary>
     ''' Comprobación ISO 13616 del IBAN: los cuatro primeros caracteres pasan al final y el número
-    ''' que resulta, con las letras como números, da resto 1 al dividirlo por 97. Se admiten
-    ''' espacios entre grupos.
+    ''' que resulta, con las letras como números, da resto 1 al dividirlo por 97. El IBAN se
+    ''' juzga tal como se escribe en el fichero, sin espacios.
     ''' </summary>
     Public Shared Function IBANCorrecto(IBAN As String) As Boolean
         If IBAN Is Nothing Then Return False
-        Dim i As String = IBAN.Replace(" ", "").ToUpperInvariant
+        Dim i As String = IBAN.ToUpperInvariant
         If Not Text.RegularExpressions.Regex.IsMatch(i, "^[A-Z]{2}[0-9]{2}[A-Z0-9]{11,30}$") Then Return False
         Return Resto97(i.Substring(4) & i.Substring(0, 4)) = 1
     End Function

@@ -407,7 +407,7 @@ Public Module StringExtensions
                 ' cOrigen and cDestino are paired by index and must be the same length. Mapped
                 ' characters are checked before the permitted list.
                 If cOrigen.Contains(StringOrigen.Substring(c, 1)) Then
-                    indice = cOrigen.IndexOf(StringOrigen.Substring(c, 1))
+                    indice = cOrigen.IndexOf(StringOrigen(c))
                     ret = ret & cDestino.Substring(indice, 1)
                 Else
                     If cPermitidos.Contains(StringOrigen.Substring(c, 1)) Then
