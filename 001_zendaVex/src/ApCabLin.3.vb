@@ -222,7 +222,7 @@ Partial Public Class ApCabLin
 
                         'Lineas
                         For Each Linea As tsGridControl In Lineas
-                            Dim DeshabilitaLinea As Boolean = Not (Linea.PropiedadesTS.Modificable = TiposModificacion.NoModificable)
+                            Dim DeshabilitaLinea As Boolean = (Linea.PropiedadesTS.Modificable = TiposModificacion.NoModificable)
                             If DeshabilitaLinea = True Then
                                 Linea.EstableceSoloLectura()
                             Else

@@ -444,7 +444,7 @@ Partial Public Class ApCabLin
     ''' <param name="Excepciones">Relación de nombres de controles que no se van a poner solo lectura</param>
     Public Sub EstableceSoloLectura(Excepciones As List(Of String), PuedeEliminar As Boolean)
         Dim c As Object
-        For Each Item In Me.ControlesTS.Where(Function(ctrl) Excepciones.Any(Function(excc) excc = ctrl.DataContext)).ToList
+        For Each Item In Me.ControlesTS.Where(Function(ctrl) Not Excepciones.Any(Function(excc) excc = ctrl.Name)).ToList
             Try
                 c = Item.Content
                 EstableceSoloLectura(c, True)
@@ -453,7 +453,7 @@ Partial Public Class ApCabLin
             End Try
 
         Next
-        For Each Rejilla In Me.Lineas.Where(Function(lei) Excepciones.Any(Function(excc) excc = lei.DataContext))
+        For Each Rejilla In Me.Lineas.Where(Function(lei) Not Excepciones.Any(Function(excc) excc = lei.Name))
             Rejilla.View.AllowEditing = False
             If Rejilla.ContextMenu IsNot Nothing AndAlso Rejilla.ContextMenu.HasItems Then
                 Dim p = DirectCast(Rejilla.ContextMenu.Items(0), MenuItem)

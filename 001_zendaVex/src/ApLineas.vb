@@ -273,7 +273,7 @@ Public Class ApLineas
                 ' indicator or an in-place editor and the value is not empty. Any error is
                 ' ignored.
                 If Keyboard.FocusedElement.GetType() = GetType(DevExpress.Xpf.Grid.RowIndicator) Or Keyboard.FocusedElement.GetType() = GetType(DevExpress.Xpf.Editors.InplaceBaseEdit) Then
-                    Dim celda As DevExpress.Xpf.Grid.EditGridCellData = sender.DataContext
+                    Dim celda As DevExpress.Xpf.Grid.EditGridCellData = CType(Keyboard.FocusedElement, FrameworkElement).DataContext
                     If celda.Value IsNot Nothing AndAlso If(celda.Value, "").ToString <> "" Then
                         RaiseEvent Enlazar(celda, True)
                     End If
@@ -353,7 +353,7 @@ Public Class ApLineas
     End Sub
 
     Public Sub Seleccionar(Celda As EditGridCellData)
-        If Celda.Value IsNot Nothing AndAlso Celda.ToString <> "" Then
+        If Celda.Value IsNot Nothing AndAlso Celda.Value.ToString <> "" Then
             RaiseEvent Enlazar(Celda, False)
         End If
     End Sub

@@ -103,15 +103,14 @@ Public Class ContenedorAplicacion
             ' still runs although no new record is created.
             If ErrorEnValidacion = False Then
                 Dim hayCambios As Boolean = False
-                ' Only a context whose direct base type is ObjectContext is checked for pending
-                ' changes. Any other context counts as unchanged, so the user is never asked to
-                ' save.
+                ' A context whose direct base type is ObjectContext is checked through its state
+                ' manager; any other context is a DbContext, checked through its change tracker.
                 If _Aplicacion.Contexto.GetType.BaseType Is GetType(ObjectContext) Then
                     Dim Contexto As ObjectContext = DirectCast(_Aplicacion.Contexto, ObjectContext)
                     Dim dirties = Contexto.ObjectStateManager.GetObjectStateEntries(System.Data.EntityState.Added Or System.Data.EntityState.Deleted Or System.Data.EntityState.Modified)
                     hayCambios = (dirties.Count > 0)
                 Else
-                    'si hay que hacer una colección distinta hay que implementarlo
+                    hayCambios = DirectCast(_Aplicacion.Contexto, System.Data.Entity.DbContext).ChangeTracker.Entries.Any(Function(en) en.State = System.Data.EntityState.Added Or en.State = System.Data.EntityState.Deleted Or en.State = System.Data.EntityState.Modified)
                 End If
 
                 If hayCambios Then
@@ -519,8 +518,8 @@ Public Class ContenedorAplicacion
 
                 Dim wb As New Workbook
 
-                ' Sheet 0 comes from the first stream, and the remaining sheets follow Lineas
-                ' order.
+                ' Sheet 0 holds the main data when it was exported (not in AplicacionSinIndice);
+                ' the last streams, one per grid, follow Lineas order.
                 For i = 0 To memoryStreams.Count - 1
                     Dim tWB As New Workbook
                     ' Each export leaves its stream positioned at the end, so it is rewound before
@@ -530,10 +529,10 @@ Public Class ContenedorAplicacion
 
                     wb.Worksheets(i).CopyFrom(tWB.Worksheets(0))
                     Dim nombrePestaña As String
-                    If i = 0 Then
+                    If i = 0 And Not (_Aplicacion.Estado = EstadosAplicacion.AplicacionSinIndice) Then
                         nombrePestaña = _Aplicacion.DescripcionRegistro
                     Else
-                        nombrePestaña = _Aplicacion.Lineas.Item(i - 1).NombreTablaBase
+                        nombrePestaña = _Aplicacion.Lineas.Item(i - (memoryStreams.Count - _Aplicacion.Lineas.Count)).NombreTablaBase
                     End If
 
                     Dim contNombre As Integer = 0

@@ -331,6 +331,9 @@ Partial Public Class ApCabLin
             Else
                 Apcl.Estado = EstadosCablin.AplicacionSinIndice
             End If
+            Apcl.uc.Dispatcher.BeginInvoke(New Action(Sub()
+                                                          Apcl.ValidarControles = True
+                                                      End Sub), System.Windows.Threading.DispatcherPriority.ContextIdle)
             Dim ventana As New dxwGenerica
             ventana.Content = gr
             ' The splash screen is closed on both the success and the failure path.

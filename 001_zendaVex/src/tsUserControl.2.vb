@@ -267,7 +267,7 @@ Partial Public MustInherit Class tsUserControl
     ''' <summary>
     ''' Errors are keyed as "TSGC-&lt;object number&gt;:&lt;row handle&gt;:&lt;field&gt;". For
     ''' example, object 3, row 5 and field Precio give "TSGC-3:5:Precio", which the prefix
-    ''' "TSGC-3:5" clears on the next validation of that row.
+    ''' "TSGC-3:5:" clears on the next validation of that row.
     ''' </summary>
     Public Sub AgregaErroresTSGC(tsgc As tsGridControl, MensajesError As Hashtable, e As DevExpress.Xpf.Grid.GridRowValidationEventArgs)
         'dado que el objeto que contiene la totalidad de errores de un formulario es un objeto persistente

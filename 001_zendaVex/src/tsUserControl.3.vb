@@ -322,10 +322,6 @@ Partial Public MustInherit Class tsUserControl
             DevExpress.Xpf.Core.DXMessageBox.Show(ex.Message, "Error")
         End Try
     End Sub
-    ''' <summary>
-    ''' Releases the record lock when a tab holding a ContenedorAplicacion closes. Exceptions are swallowed,
-    ''' so a failure here never stops the tab from closing.
-    ''' </summary>
     Private Shared dmConCerrandoDocitem As DockLayoutManager
 
     ''' <summary>
@@ -339,6 +335,10 @@ Partial Public MustInherit Class tsUserControl
         End If
     End Sub
 
+    ''' <summary>
+    ''' Releases the record lock when a tab holding a ContenedorAplicacion closes. Exceptions are swallowed,
+    ''' so a failure here never stops the tab from closing.
+    ''' </summary>
     Private Shared Sub Cerrando_Docitem(sender As Object, e As DevExpress.Xpf.Docking.Base.ItemCancelEventArgs)
 
         Try

@@ -333,7 +333,7 @@ Partial Public MustInherit Class tsUserControl
                     ' is only refreshed.
                     If QuitarCheck = True OrElse DXMessageBox.Show("¿Está seguro de querer eliminar los registros seleccionados?", "Atención", Windows.MessageBoxButton.YesNo) = MessageBoxResult.Yes Then
                         Try
-                            If QuitarCheck = False Then
+                            If QuitarCheck = False AndAlso Me.Contexto.GetType.BaseType Is GetType(System.Data.Objects.ObjectContext) Then
                                 Dim InterfaceOC As System.Data.Objects.ObjectContext = CType(Me.Contexto, System.Data.Objects.ObjectContext)
                                 For Each Elemento In Me.GridSeleccion.ElementosSeleccionados
                                     CType(Me.Contexto, System.Data.Objects.ObjectContext).DeleteObject(Elemento)
@@ -345,6 +345,11 @@ Partial Public MustInherit Class tsUserControl
                                 Else
                                     InterfaceOC.SaveChanges()
                                 End If
+                            ElseIf QuitarCheck = False Then
+                                For Each Elemento In Me.GridSeleccion.ElementosSeleccionados
+                                    CType(Me.Contexto, System.Data.Entity.DbContext).Entry(Elemento).State = System.Data.EntityState.Deleted
+                                Next
+                                GuardadbContext()
                             End If
                             Me.RefrescaUC(False, False)
                         Catch ex As Exception
@@ -366,6 +371,9 @@ Partial Public MustInherit Class tsUserControl
                             Else
                                 InterfaceOC.SaveChanges()
                             End If
+                        ElseIf QuitarCheck = False Then
+                            CType(Me.Contexto, System.Data.Entity.DbContext).Entry(Me.DataContext).State = System.Data.EntityState.Deleted
+                            GuardadbContext()
                         End If
                         RaiseEvent DespuesEliminar(sender)
                         ' Other open applications are refreshed only in SoloDespuesGuardar mode

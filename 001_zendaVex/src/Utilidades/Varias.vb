@@ -9,13 +9,12 @@ Imports norbeno.Extensiones
 Namespace Utilidades
 Public Class Varias
     ''' <summary>
-    ''' Objeto is late-bound and must expose Children. The checks compare exact runtime types, so
-    ''' only a child whose type is exactly Control is toggled, and only a LayoutGroup or Grid is
-    ''' walked into.
+    ''' Objeto is late-bound and must expose Children. Every child that is a Control (any editor)
+    ''' is toggled, and only a child whose type is exactly LayoutGroup or Grid is walked into.
     ''' </summary>
     Public Shared Sub EstableceSoloLecturaRecursivo(Objeto As Object, SoloLectura As Boolean)
         For Each Hijo In Objeto.Children
-            If Hijo.GetType Is GetType(Controls.Control) Then
+            If TypeOf Hijo Is Controls.Control Then
                 Hijo.isEnabled = Not SoloLectura
             ElseIf Hijo.GetType Is GetType(DevExpress.Xpf.LayoutControl.LayoutGroup) _
             Or Hijo.GetType Is GetType(System.Windows.Controls.Grid) Then
