@@ -51,9 +51,9 @@ namespace IronOcr
             if (EnhanceContrast && pix.Depth != 1)
                 Levels(pix, true);
             float dpi = image.HorizontalResolution;
-            if (EnhanceResolution && dpi > 0 && dpi < 300)
+            float factor = Enlargement(image);
+            if (factor != 1)
             {
-                float factor = Math.Min(300 / dpi, 4);
                 pix = Replace(pix, pix.Scale(factor, factor));
                 dpi *= factor;
             }
@@ -73,6 +73,13 @@ namespace IronOcr
             if (dpi > 0)
                 pix.XRes = pix.YRes = (int)Math.Round(dpi);
             return pix;
+        }
+
+        /// <summary>How many times PrepareImage enlarges the image for EnhanceResolution: to 300 dpi, at most 4.</summary>
+        internal float Enlargement(Bitmap image)
+        {
+            float dpi = image.HorizontalResolution;
+            return EnhanceResolution && dpi > 0 && dpi < 300 ? Math.Min(300 / dpi, 4) : 1;
         }
 
         private static Pix Replace(Pix old, Pix result)

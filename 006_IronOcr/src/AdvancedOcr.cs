@@ -4,6 +4,7 @@ using System.Drawing;
 using System.Drawing.Imaging;
 using System.IO;
 using System.Linq;
+using System.Text.RegularExpressions;
 using System.Threading.Tasks;
 using Microsoft.Win32;
 using Tesseract;
@@ -559,9 +560,12 @@ namespace IronOcr
                 // An engine is requested per page inside the parallel body, not once per call.
                 var tesseractEngine = ReadOcr(image);
                 var tesseractPage = tesseractEngine.Process(image);
+                // Tesseract's boxes are in pixels of the enlarged image; Px gives them in the image's own.
+                float enlargement = Enlargement(image);
+                int Px(int value) => (int)Math.Round(value / enlargement);
                 page.Accuracy = tesseractPage.GetMeanConfidence();
                 // The argument is the 0-based page number written into the hOCR output.
-                page.HOCROutput = tesseractPage.GetHOCRText(0);
+                page.HOCROutput = Regex.Replace(tesseractPage.GetHOCRText(0), @"(?<=bbox[ \d]* )\d+", m => Px(int.Parse(m.Value)).ToString());
                 page.BlockText = tesseractPage.GetText();
                 page.PageNumber = imageTuple.Item1;
                 var resultIter = tesseractPage.GetIterator();
@@ -574,14 +578,14 @@ namespace IronOcr
                     page.Lines.Add(line);
                     line.Words = new List<OcrResult.OcrPage.OcrWord>();
                     line.Page = page;
-                    // Although stored as a line, the text, confidence and bounds come from the
-                    // paragraph level. A missing box yields 0 for that coordinate.
-                    line.Text = resultIter.GetText(PageIteratorLevel.Para);
-                    line.Accuracy = resultIter.GetConfidence(PageIteratorLevel.Para);
-                    line.X = resultIter.TryGetBoundingBox(PageIteratorLevel.Para, out Rect lineBounds) ? lineBounds.X1 : 0;
-                    line.Y = resultIter.TryGetBoundingBox(PageIteratorLevel.Para, out lineBounds) ? lineBounds.Y1 : 0;
-                    line.Height = resultIter.TryGetBoundingBox(PageIteratorLevel.Para, out lineBounds) ? lineBounds.Height : 0;
-                    line.Width = resultIter.TryGetBoundingBox(PageIteratorLevel.Para, out lineBounds) ? lineBounds.Width : 0;
+                    // The text, confidence and bounds are the text line's. A missing box yields 0
+                    // for that coordinate.
+                    line.Text = resultIter.GetText(PageIteratorLevel.TextLine);
+                    line.Accuracy = resultIter.GetConfidence(PageIteratorLevel.TextLine);
+                    line.X = resultIter.TryGetBoundingBox(PageIteratorLevel.TextLine, out Rect lineBounds) ? Px(lineBounds.X1) : 0;
+                    line.Y = resultIter.TryGetBoundingBox(PageIteratorLevel.TextLine, out lineBounds) ? Px(lineBounds.Y1) : 0;
+                    line.Height = resultIter.TryGetBoundingBox(PageIteratorLevel.TextLine, out lineBounds) ? Px(lineBounds.Y2) - Px(lineBounds.Y1) : 0;
+                    line.Width = resultIter.TryGetBoundingBox(PageIteratorLevel.TextLine, out lineBounds) ? Px(lineBounds.X2) - Px(lineBounds.X1) : 0;
                     //loop through words
                     do
                     {
@@ -590,10 +594,10 @@ namespace IronOcr
                         // When Tesseract reports no box, the word keeps default coordinates.
                         if (resultIter.TryGetBoundingBox(PageIteratorLevel.Word, out currentWordBounds))
                         {
-                            currentWord.X = currentWordBounds.X1;
-                            currentWord.Y = currentWordBounds.Y1;
-                            currentWord.Height = currentWordBounds.Height;
-                            currentWord.Width = currentWordBounds.Width;
+                            currentWord.X = Px(currentWordBounds.X1);
+                            currentWord.Y = Px(currentWordBounds.Y1);
+                            currentWord.Height = Px(currentWordBounds.Y2) - currentWord.Y;
+                            currentWord.Width = Px(currentWordBounds.X2) - currentWord.X;
                         }
 
                         currentWord.Page = page;

@@ -21,7 +21,6 @@ namespace IronOcr
             public ZXing.Result[] Barcodes;
             public OcrResult Result;
 
-            /// <summary>Boxes are in pixels of the image Tesseract read (see EnhanceResolution and RotateAndStraighten).</summary>
             public class OcrLine
             {
                 public OcrPage Page;

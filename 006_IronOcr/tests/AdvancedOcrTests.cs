@@ -95,6 +95,32 @@ public class AdvancedOcrTests : IDisposable
     }
 
     [Fact]
+    public void WordBoxOfAnEnlargedImageFileIsWhereTheWordWasDrawn()
+    {
+        var image = Draw(420, 80, Color.Black, Color.White, ("HELLO", 100, 20));
+        image.SetResolution(96, 96);
+        var page = new AdvancedOcr().Read(Save(image, "96.png", ImageFormat.Png)).Pages.Single();
+
+        // Drawn at (100, 20), its ink spans x 104 to 202 and y 28 to 50.
+        var word = page.Words.Single();
+        Assert.InRange(word.X, 100, 108);
+        Assert.InRange(word.Y, 24, 32);
+        Assert.InRange(word.X + word.Width, 198, 206);
+        Assert.InRange(word.Y + word.Height, 46, 54);
+        Assert.Contains($"bbox {word.X} {word.Y} {word.X + word.Width} {word.Y + word.Height};", page.HOCROutput);
+    }
+
+    [Fact]
+    public void EachLineOfAParagraphHasItsOwnTextAndBox()
+    {
+        var image = Draw(520, 130, Color.Black, Color.White, ("FIRST LINE HERE", 20, 20), ("SECOND LINE TOO", 20, 60));
+        var lines = new AdvancedOcr().Read(image).Pages.Single().Lines;
+
+        Assert.Equal(new[] { "FIRST LINE HERE", "SECOND LINE TOO" }, lines.Select(l => l.Text.Trim()));
+        Assert.True(lines[0].Y + lines[0].Height <= lines[1].Y, "first line's box above the second's");
+    }
+
+    [Fact]
     public void SeveralFilesGivePagesInOrderAndAPdfAmongThemNoFalseWarning()
     {
         var files = new[]
