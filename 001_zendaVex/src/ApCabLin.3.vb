@@ -287,11 +287,11 @@ Partial Public Class ApCabLin
                 Select Case BaseEditConFoco.GetType
                     Case GetType(TextEdit), GetType(PasswordBoxEdit), GetType(ButtonEdit), GetType(DateEdit), GetType(ComboBoxEdit), GetType(LookUpEdit)
                         Dim cbg As BindingExpression = BaseEditConFoco.GetBindingExpression(BaseEdit.EditValueProperty)
-                        ' With WaitForValidValue, validation runs before the source is written. In
-                        ' the other mode the source is written first and then validated.
+                        ' With WaitForValidValue, validation runs first and only a valid value is
+                        ' written to the source. In the other mode the source is written first and
+                        ' then validated.
                         If Configuracion.ComportamientoValidacion = InvalidValueBehavior.WaitForValidValue Then
-                            BaseEditConFoco.DoValidate()
-                            If cbg IsNot Nothing Then
+                            If BaseEditConFoco.DoValidate() AndAlso cbg IsNot Nothing Then
                                 If cbg.IsDirty Then
                                     cbg.UpdateSource()
                                 End If
@@ -415,6 +415,7 @@ Partial Public Class ApCabLin
                                 ' change.
                                 If CambiarEstado(Estado, EstadosCablin.ModificandoRegistro, True) = True Then
                                     RaiseEvent EstadoCambiado(Estado, EstadosCablin.ModificandoRegistro)
+                                    _Estado = EstadosCablin.ModificandoRegistro
                                 End If
                             End If
                         End If
@@ -450,6 +451,8 @@ Partial Public Class ApCabLin
             If DXSplashScreen.IsActive = True Then
                 DXSplashScreen.Close()
             End If
+            ' Nothing was saved, so the save counts as cancelled.
+            Cancelar = True
             Dim mensaje = "Los datos cargados fueron modificados por otro proceso por lo que no pueden ser guardados. Se mostrarán los nuevos datos."
             DXMessageBox.Show(mensaje, "Atención")
 

@@ -363,7 +363,8 @@ Partial Public Class ApCabLin
                 tsgr.LanzaDespuesEliminar(tsgr)
             End If
         Catch ex As Exception
-            Console.WriteLine(ex.Message)
+            If DelegadoErrorNoControlado IsNot Nothing Then DelegadoErrorNoControlado.Invoke(Me, ex)
+            DXMessageBox.Show(ex.Message, "Error Eliminando")
         End Try
     End Sub
 

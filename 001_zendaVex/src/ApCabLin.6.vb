@@ -213,6 +213,9 @@ Partial Public Class ApCabLin
                 Case ".csv"
                     view.ExportToCsv(sd.FileName)
 
+                Case Else
+                    ' Nothing was written, so there is no file to open.
+                    Exit Sub
             End Select
 
             ' This opens the saved file with the program associated with it.
@@ -247,8 +250,8 @@ Partial Public Class ApCabLin
             preview.Link.CreateDocument(True)
 
         Catch ex As Exception
-            ' Preview failures are written only to the console.
-            Console.WriteLine(ex.Message)
+            If DelegadoErrorNoControlado IsNot Nothing Then DelegadoErrorNoControlado.Invoke(Me, ex)
+            DXMessageBox.Show(ex.Message, "Error Exportando")
         End Try
 
     End Sub

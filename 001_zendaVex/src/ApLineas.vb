@@ -181,7 +181,10 @@ Public Class ApLineas
         Try
             RaiseEvent Enlazar(Nothing, True)
         Catch ex As Exception
-
+            If DelegadoErrorNoControlado IsNot Nothing Then
+                DelegadoErrorNoControlado.Invoke(Me, ex)
+            End If
+            DXMessageBox.Show(ex.Message, "Error Enlazando")
         End Try
     End Sub
 
@@ -307,14 +310,16 @@ Public Class ApLineas
             Rejilla.View.CommitEditing()
             Dim Resp = DXMessageBox.Show("¿Está seguro de querer eliminar los " & ElementosSeleccionados.GetSelectionCount().ToString & " registros seleccionados?", "Atención", MessageBoxButton.YesNo)
             If Resp = MessageBoxResult.Yes Then
-                For Each rwh In ElementosSeleccionados.GetSelectedrwh
+                ' The rows are taken by the list index they were checked at before any is
+                ' deleted, so sorting, filtering or earlier deletions do not shift them.
+                For Each Fila In ElementosSeleccionados.GetSelectedrwh.Select(Function(i) Rejilla.GetRowByListIndex(i)).ToList
                     ' Each selected row is deleted and saved on its own, so a failure part way
                     ' leaves the earlier rows deleted and saved and skips the rest. A row whose
                     ' AntesEliminar handler sets Cancelar is left in place.
-                    Dim Cancelar As Boolean
-                    RaiseEvent AntesEliminar(Rejilla.GetRow(rwh), Cancelar)
+                    Dim Cancelar As Boolean = False
+                    RaiseEvent AntesEliminar(Fila, Cancelar)
                     If Not Cancelar Then
-                        Contexto.DeleteObject(Rejilla.GetRow(rwh))
+                        Contexto.DeleteObject(Fila)
                         If Me.Contexto.GetType().GetInterfaces.Contains(GetType(ItsObjectContext)) Then
                             CType(Contexto, ItsObjectContext).GuardarCambios()
                         Else
@@ -397,7 +402,7 @@ Public Class ApLineas
                 e.Value = ElementosSeleccionados.GetIsSelected(ind)
             End If
             If e.IsSetData Then
-                ElementosSeleccionados.SetIsSelected(e.Source.GetRowHandleByListIndex(e.ListSourceRowIndex), ind, e.Value)
+                ElementosSeleccionados.SetIsSelected(e.ListSourceRowIndex, ind, e.Value)
                 ' This is recomputed on every checkbox change, using the selection toggle button's
                 ' state.
                 ContenedorL.btEliminar.IsEnabled = PermisosConcedidos.Eliminar And ElementosSeleccionados.GetSelectionCount() > 0 And ContenedorL.btSeleccionar.IsChecked

@@ -72,11 +72,10 @@ Public Class ContenedorAplicacion
                     'Recuperar bindingExpresion para forzar la asignación
                     Dim Exp As BindingExpression = EditorGanaFoco.GetBindingExpression(BaseEdit.EditValueProperty)
                     ' The order depends on the configured behaviour. With WaitForValidValue the
-                    ' editor validates before the binding writes to the source. Otherwise the
-                    ' pending value is written first and validated afterwards.
+                    ' editor validates first and only a valid value is written to the source.
+                    ' Otherwise the pending value is written first and validated afterwards.
                     If Configuracion.ComportamientoValidacion = InvalidValueBehavior.WaitForValidValue Then
-                        EditorGanaFoco.DoValidate()
-                        If Not (Exp Is Nothing OrElse Exp.IsDirty = False) Then
+                        If EditorGanaFoco.DoValidate() AndAlso Not (Exp Is Nothing OrElse Exp.IsDirty = False) Then
                             Exp.UpdateSource()
                         End If
                     Else
@@ -225,17 +224,16 @@ Public Class ContenedorAplicacion
     Private Sub beAcciones_EditValueChanged(sender As Object, e As RoutedEventArgs)
         Dim idAccion As Integer = beAcciones.EditValue
         Dim lstAcciones As List(Of Accion) = CType(cbAcciones.ItemsSource, List(Of Accion))
-        ' The selected id must exist in the list: First throws when nothing matches, and that
-        ' includes a cleared value read as 0.
-        Dim accionSeleccionada As Accion = (From A In lstAcciones Where A.idAccion = idAccion).First
-        btAcciones.Hint = accionSeleccionada.Descripcion
+        ' A cleared value read as 0, or an id not in the list, leaves no hint.
+        Dim accionSeleccionada As Accion = (From A In lstAcciones Where A.idAccion = idAccion).FirstOrDefault
+        btAcciones.Hint = accionSeleccionada?.Descripcion
     End Sub
 
     Private Sub bePlantilla_EditValueChanged(sender As Object, e As RoutedEventArgs)
         Dim idPlantilla As Integer = bePlantilla.EditValue
         Dim lstPlantillas As List(Of Plantilla) = CType(cbPlantillaAImprimir.ItemsSource, List(Of Plantilla))
-        Dim plantillaSeleccionada As Plantilla = (From P In lstPlantillas Where P.idPlantilla = idPlantilla).First
-        btImprimirPlantilla.Hint = plantillaSeleccionada.Descripcion & " (F7) "
+        Dim plantillaSeleccionada As Plantilla = (From P In lstPlantillas Where P.idPlantilla = idPlantilla).FirstOrDefault
+        btImprimirPlantilla.Hint = If(plantillaSeleccionada Is Nothing, Nothing, plantillaSeleccionada.Descripcion & " (F7) ")
     End Sub
 
 
@@ -243,10 +241,9 @@ Public Class ContenedorAplicacion
         Try
             If Not (_Aplicacion Is Nothing) Then
                 If Not (_Aplicacion.Contexto Is Nothing) Then
-                    ' This is an exact type test: a context whose class derives from ObjectContext
-                    ' does not pass it and its connection is left as is. Errors during unload are
-                    ' ignored.
-                    If _Aplicacion.Contexto.GetType Is GetType(ObjectContext) Then
+                    ' Any ObjectContext, generated subclasses included, has its connection closed.
+                    ' Errors during unload are ignored.
+                    If TypeOf _Aplicacion.Contexto Is ObjectContext Then
                         Dim Contexto As ObjectContext = DirectCast(_Aplicacion.Contexto, ObjectContext)
                         If Contexto.Connection.State <> ConnectionState.Closed Then
                             Contexto.Connection.Close()
@@ -395,11 +392,9 @@ Public Class ContenedorAplicacion
             Dec = norbeno.Utilidades.deserializar(System.Text.Encoding.Unicode.GetString(Diseño), Dec.GetType)
 
             Dim lstGrids As List(Of tsGridControl) = Nothing
-            ' This walks this control's own visual tree instead of Lineas, so the list also holds
-            ' gcErrores from the message panel. Every grid found, named or not, advances the
-            ' counter. An unnamed grid's tsRejilla-n here therefore follows tree order, not its
-            ' position in Lineas.
-            modExtensiones.ObtieneHijosDeTipo(Of tsGridControl)(Me, lstGrids)
+            ' The grids are Lineas, as when saving and restoring, so an unnamed grid gets the same
+            ' tsRejilla-n that its layout was saved under.
+            lstGrids = _Aplicacion.Lineas
 
             Dim cont As Integer
             For Each tGrid As tsGridControl In lstGrids

@@ -196,10 +196,10 @@ Public Class ContenedorCabLin
 
         Dim idAccion As Integer = beAcciones.EditValue
         Dim lst As List(Of Accion) = cbAcciones.ItemsSource
-        ' First throws when no action has this id, including 0 from a cleared selection.
+        ' A cleared selection (0) or an id not in the list leaves no hint.
         ' ItemsSource must be a List(Of Accion).
-        Dim Acc = lst.Where(Function(a) a.idAccion = idAccion).First
-        btAcciones.Hint = Acc.Descripcion
+        Dim Acc = lst.Where(Function(a) a.idAccion = idAccion).FirstOrDefault
+        btAcciones.Hint = Acc?.Descripcion
 
     End Sub
 
@@ -207,9 +207,9 @@ Public Class ContenedorCabLin
 
         Dim idPlantilla As Integer = bePlantilla.EditValue
         Dim lst As List(Of Plantilla) = cbPlantillaAImprimir.ItemsSource
-        ' First throws when no template matches the id.
-        Dim Pl = lst.Where(Function(p) p.idPlantilla = idPlantilla).First
-        btImprimirPlantilla.Hint = "Imprimir " & Pl.Descripcion
+        ' A cleared selection (0) or an id not in the list leaves no hint.
+        Dim Pl = lst.Where(Function(p) p.idPlantilla = idPlantilla).FirstOrDefault
+        btImprimirPlantilla.Hint = If(Pl Is Nothing, Nothing, "Imprimir " & Pl.Descripcion)
 
     End Sub
 
@@ -481,12 +481,14 @@ Public Class ContenedorCabLin
                     End If
 
 
+                Catch
+
+                Finally
+                    ' A sheet is added even after a failed stream, so later sheets keep their
+                    ' index.
                     If c < lstMS.Count - 1 Then
                         nwb.Worksheets.Add()
                     End If
-
-                Catch
-
                 End Try
 
 
@@ -536,7 +538,7 @@ Public Class ContenedorCabLin
                 End Try
             Next
 
-            ' The file is saved in the format left by the last line grid whose extension matched.
+            ' The file is saved in the format of the chosen file's extension.
             nwb.SaveDocument(sfd.FileName, formato)
             System.Diagnostics.Process.Start(sfd.FileName)
 

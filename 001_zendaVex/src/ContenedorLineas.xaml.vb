@@ -93,6 +93,7 @@ Partial Public Class ContenedorLineas
                 Case ".xls" : treeList.ExportToXls(saveFileDialog.FileName)
                 Case ".xlsx" : treeList.ExportToXlsx(saveFileDialog.FileName)
                 Case ".csv" : treeList.ExportToCsv(saveFileDialog.FileName)
+                Case Else : Exit Sub ' Nothing was written, so there is no file to open.
             End Select
             Process.Start(saveFileDialog.FileName)
         End If
@@ -124,8 +125,8 @@ Partial Public Class ContenedorLineas
             linkPreviewModel1.Link.CreateDocument(True)
 
         Catch ex As Exception
-            ' Any failure here is only written to the console; the user sees no message.
-            Console.WriteLine(ex.Message)
+            If apLinea.DelegadoErrorNoControlado IsNot Nothing Then apLinea.DelegadoErrorNoControlado.Invoke(apLinea, ex)
+            DXMessageBox.Show(ex.Message, "Error Exportando")
         End Try
 
     End Sub
@@ -209,10 +210,11 @@ Partial Public Class ContenedorLineas
             ' The grid is refreshed once after all cells are set, not once per row.
             apLinea.Rejilla.RefreshData()
         Catch ex As Exception
-            Debug.Write(ex.Message)
+            ' A failed inversion is reported and raises no invert event.
+            If apLinea.DelegadoErrorNoControlado IsNot Nothing Then apLinea.DelegadoErrorNoControlado.Invoke(apLinea, ex)
+            DXMessageBox.Show(ex.Message, "Error Invirtiendo")
+            Exit Sub
         End Try
-        ' The invert event fires even when the inversion failed partway, because errors are only
-        ' written to Debug.
         apLinea.LanzaEventoInvertirSeleccion()
 
     End Sub

@@ -1,15 +1,15 @@
 ''' <summary>
 ''' The rows checked in a list screen, keyed by each record's index value so a check follows
-''' its record through sorting and filtering; each key keeps the grid row handle it was
-''' checked on, for acting on that row.
+''' its record through sorting and filtering; each key keeps the list-source index it was
+''' checked at, for acting on that row.
 ''' </summary>
 Public Class SelectionHelper(Of T)
 
     Private ReadOnly Seleccionados As New Dictionary(Of T, Integer)
 
-    Public Sub SetIsSelected(RowHandle As Integer, Clave As T, Valor As Boolean)
+    Public Sub SetIsSelected(IndiceLista As Integer, Clave As T, Valor As Boolean)
         If Valor Then
-            Seleccionados(Clave) = RowHandle
+            Seleccionados(Clave) = IndiceLista
         Else
             Seleccionados.Remove(Clave)
         End If

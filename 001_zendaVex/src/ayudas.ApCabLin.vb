@@ -78,7 +78,7 @@ Partial Public Class ApCabLin
                                         valor = EO.GetType().GetProperty(campo).GetValue(EO)
                                         ' Trailing and leading spaces in the edited row's text are
                                         ' dropped before comparing.
-                                        If valor.GetType Is GetType(String) Then
+                                        If valor IsNot Nothing AndAlso valor.GetType Is GetType(String) Then
                                             valor = valor.ToString.Trim
                                         End If
                                         ' Walks the bound list from index 0 until
@@ -127,12 +127,12 @@ Partial Public Class ApCabLin
     'Tipos 
     'Usando la BD
     Private Function CompruebaUnico(c As tsLayoutItem, Optional valor As Object = Nothing) As Boolean
+        Dim bd As DbConnection = Nothing
         Try
             ' Starts as True, so fields not marked Unico, CheckEdit content and editor types not
             ' listed below always count as unique.
             CompruebaUnico = True
             If c.PropiedadesTS.Unico Then
-                Dim bd As DbConnection
                 Dim micon As DbCommand
                 ' Builds a connection for the type configured for database NumeroBD. Any other
                 ' type throws before a connection is opened.
@@ -214,6 +214,9 @@ Partial Public Class ApCabLin
             End If
         Catch ex As Exception
             Throw New Exception(ex.Message, ex)
+        Finally
+            ' The connection opened for the check is closed whatever its result.
+            If bd IsNot Nothing Then bd.Dispose()
         End Try
     End Function
 
@@ -233,10 +236,11 @@ Partial Public Class ApCabLin
                 Case GetType(MySqlConnection)
                     Dim micon As MySqlCommand = New MySqlCommand
                     micon = bd.CreateCommand
-                    ' With MySQL, a new record or one without an entity key is checked against the
-                    ' whole table. Otherwise the row whose index field equals the current key is
-                    ' left out, so a record being edited never clashes with its own stored value.
-                    If Estado = EstadosCablin.Nuevo OrElse DataContext.entitykey Is Nothing Then
+                    ' With MySQL, a new record, one without an entity key or a screen without an
+                    ' index field is checked against the whole table. Otherwise the row whose index
+                    ' field equals the current key is left out, so a record being edited never
+                    ' clashes with its own stored value.
+                    If Estado = EstadosCablin.Nuevo OrElse DataContext.entitykey Is Nothing OrElse IApCL.CampoIndice = "" Then
                         micon.CommandText = "select " & NombreTablaBase & "." & campito & " from " & NombreTablaBase & " where " & NombreTablaBase & "." & campito & " = @Campo"
                         micon.Parameters.AddWithValue("Campo", valor)
                     Else
@@ -244,15 +248,17 @@ Partial Public Class ApCabLin
                         micon.Parameters.AddWithValue("Campo", valor)
                         micon.Parameters.AddWithValue("Indice", DataContext.entitykey.entitykeyvalues(0).value)
                     End If
-                    Dim myr As MySqlDataReader = micon.ExecuteReader(System.Data.CommandBehavior.SequentialAccess)
-                    ' True means no row holds the value, so the value is unique.
-                    Return myr.HasRows = False
+                    Using myr As MySqlDataReader = micon.ExecuteReader(System.Data.CommandBehavior.SequentialAccess)
+                        ' True means no row holds the value, so the value is unique.
+                        Return myr.HasRows = False
+                    End Using
                 Case GetType(System.Data.SqlClient.SqlConnection)
                     Dim micon As New System.Data.SqlClient.SqlCommand
                     micon = bd.CreateCommand
-                    ' For SQL Server and Oracle, only the Nuevo state skips the key. In every
-                    ' other state DataContext.entitykey must be set before this call.
-                    If Estado = EstadosCablin.Nuevo Then
+                    ' For SQL Server and Oracle, only the Nuevo state and a screen without an index
+                    ' field skip the key. In every other state DataContext.entitykey must be set
+                    ' before this call.
+                    If Estado = EstadosCablin.Nuevo OrElse IApCL.CampoIndice = "" Then
                         micon.CommandText = "select " & NombreTablaBase & "." & campito & " from " & NombreTablaBase & " where " & NombreTablaBase & "." & campito & " = @Campo"
                         micon.Parameters.AddWithValue("Campo", valor)
                     Else
@@ -260,12 +266,13 @@ Partial Public Class ApCabLin
                         micon.Parameters.AddWithValue("Campo", valor)
                         micon.Parameters.AddWithValue("Indice", DataContext.entitykey.entitykeyvalues(0).value)
                     End If
-                    Dim myr As System.Data.SqlClient.SqlDataReader = micon.ExecuteReader(System.Data.CommandBehavior.SequentialAccess)
-                    Return myr.HasRows = False
+                    Using myr As System.Data.SqlClient.SqlDataReader = micon.ExecuteReader(System.Data.CommandBehavior.SequentialAccess)
+                        Return myr.HasRows = False
+                    End Using
                 Case GetType(OracleConnection)
                     Dim micon As New OracleCommand
                     micon = bd.CreateCommand
-                    If Estado = EstadosCablin.Nuevo Then
+                    If Estado = EstadosCablin.Nuevo OrElse IApCL.CampoIndice = "" Then
                         ' Oracle binds parameters with ":" where the other providers use "@".
                         micon.CommandText = "select " & NombreTablaBase & "." & campito & " from " & NombreTablaBase & " where " & NombreTablaBase & "." & campito & " = :Campo"
                         micon.Parameters.Add("Campo", valor)
@@ -274,8 +281,9 @@ Partial Public Class ApCabLin
                         micon.Parameters.Add("Campo", valor)
                         micon.Parameters.Add("Indice", DataContext.entitykey.entitykeyvalues(0).value)
                     End If
-                    Dim myr As OracleDataReader = micon.ExecuteReader(System.Data.CommandBehavior.SequentialAccess)
-                    Return myr.HasRows = False
+                    Using myr As OracleDataReader = micon.ExecuteReader(System.Data.CommandBehavior.SequentialAccess)
+                        Return myr.HasRows = False
+                    End Using
                 Case Else
                     Throw New Exception("Tipo de BD no soportado")
             End Select

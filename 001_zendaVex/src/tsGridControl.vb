@@ -161,7 +161,7 @@ Protected Overrides Sub OnItemsSourceChanged(ByVal oldValue As Object, ByVal new
 	' Seeds one unselected entry per source item.
 	Dim c As Integer = 0
 	For Each obj As Object In enumerable
-		selection(Math.Max(System.Threading.Interlocked.Increment(c), c - 1)) = False
+		selection(System.Threading.Interlocked.Increment(c) - 1) = False
 	Next obj
 End Sub
 
@@ -202,11 +202,11 @@ Private Sub MyGridControl_CustomRowFilter(ByVal sender As Object, ByVal e As Row
 		If gridControl1 Is Nothing Then Return
 
 		Dim frase As String = gridControl1.View.SearchString.NothingAVacio
-		If frase = "" Then Return
+		If frase.Trim = "" Then Return
 
-		' Splitting on single spaces turns a double space into an empty term, and an empty term
-		' matches every cell.
-		Dim substrings As String() = RemoveDiacriticsCustom(frase.ToLowerInvariant()).Split(New Char() {" "c})
+		' Empty terms from repeated or trailing spaces are dropped, since an empty term would
+		' match every cell.
+		Dim substrings As String() = RemoveDiacriticsCustom(frase.ToLowerInvariant()).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
 
 		' The row starts hidden and becomes visible if any visible column contains any term.
 		' Handled replaces the built-in search filter.
@@ -400,14 +400,15 @@ Public Property PopupFilterModeInicializado As Boolean
 
 	Private Sub tsGridControl_PreviewKeyDown(sender As Object, e As System.Windows.Input.KeyEventArgs) Handles Me.PreviewKeyDown
 		Select Case e.Key
-			' Key.Add and Key.Subtract are the numpad plus and minus keys.
+			' Key.Add and Key.Subtract are the numpad plus and minus keys; an open cell editor
+			' keeps them, so it can take a sign.
 			Case Key.Add
-				If _SeleccionMultiple Then
+				If _SeleccionMultiple AndAlso Not View.IsEditing Then
 					SelectAll()
 					e.Handled = True
 				End If
 			Case Key.Subtract
-				If _SeleccionMultiple Then
+				If _SeleccionMultiple AndAlso Not View.IsEditing Then
 					UnselectAll()
 					e.Handled = True
 				End If

@@ -96,7 +96,7 @@ Partial Public MustInherit Class tsUserControl
                             _ContenedorAplicacion.btActualizar.IsEnabled = True
                             For Each Item In ControlesTS
                                 Try : valor = Item.Content
-                                    EstableceSoloLectura(valor, ModoSuperUsuario Or Item.PropiedadesTS.Modificable = TiposModificacion.NoModificable Or Item.PropiedadesTS.Modificable = TiposModificacion.ModificableEnExistentes)
+                                    EstableceSoloLectura(valor, Not ModoSuperUsuario And (Item.PropiedadesTS.Modificable = TiposModificacion.NoModificable Or Item.PropiedadesTS.Modificable = TiposModificacion.ModificableEnExistentes))
                                 Catch ex As Exception
                                     'esto es, que algunos componentes no implementan las interfaces necesarias
                                 End Try
@@ -151,7 +151,7 @@ Partial Public MustInherit Class tsUserControl
                                 End Try
                             Next
                             For Each gc In Lineas
-                                Dim SoloLectura = ModoSuperUsuario Or Not (gc.PropiedadesTS.Modificable = TiposModificacion.Modificable Or gc.PropiedadesTS.Modificable = TiposModificacion.ModificableEnExistentes)
+                                Dim SoloLectura = Not (ModoSuperUsuario Or gc.PropiedadesTS.Modificable = TiposModificacion.Modificable Or gc.PropiedadesTS.Modificable = TiposModificacion.ModificableEnExistentes)
                                 If SoloLectura Then
                                     gc.EstableceSoloLectura()
                                 Else

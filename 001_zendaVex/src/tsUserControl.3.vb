@@ -45,7 +45,8 @@ Partial Public MustInherit Class tsUserControl
             Case Key.F8
                 'NO LO PONGO COMO ATAJO A TECLADO, PORQUE SI NO NO FUNCIONABA 
                 'en la Barra principal He puesto KeyGesture=F8 y dicho ItemClick me llamaba a LimpiaPestaña
-                ApCabLin.dm.DockController.RemovePanel(docpanel)
+                ' A screen opened as a window has no panel to remove.
+                If docpanel IsNot Nothing AndAlso ApCabLin.dm IsNot Nothing Then ApCabLin.dm.DockController.RemovePanel(docpanel)
             Case Key.Pause
                 ' Shift+Pause can only switch super-user mode on, never off, and only when a
                 ' FuncionModoSuperUsuario is configured.

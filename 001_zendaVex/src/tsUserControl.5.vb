@@ -303,9 +303,8 @@ Partial Public MustInherit Class tsUserControl
                                     ' A grid without its own table name inherits the screen's,
                                     ' which the length lookup below needs.
                                     If a.NombreTablaBase Is Nothing OrElse a.NombreTablaBase.ToString = "" Then a.NombreTablaBase = NombreTablaBase
-                                    ' Contexto is not checked for Nothing here, so it must be set
-                                    ' before a grid with text columns is walked.
-                                    If Contexto.GetType.BaseType Is GetType(ObjectContext) Or Contexto.GetType.BaseType Is GetType(DbContext) Then
+                                    ' Without a Contexto no length is looked up, as for the editors.
+                                    If Contexto IsNot Nothing AndAlso (Contexto.GetType.BaseType Is GetType(ObjectContext) Or Contexto.GetType.BaseType Is GetType(DbContext)) Then
                                         ' The looked-up length is assigned whatever its value,
                                         ' including 0.
                                         tes.MaxLength = ApCabLin.GetMaxlenght(ContextoOc, a.NombreTablaBase, col.FieldName)

@@ -303,7 +303,8 @@ Partial Public MustInherit Class tsUserControl
                 tsgc.RefreshData()
                 tsgc.LanzaDespuesEliminar(tsgc)
             Catch ex As Exception
-                Console.WriteLine(ex.Message)
+                If DelegadoErrorNoControlado IsNot Nothing Then DelegadoErrorNoControlado.Invoke(Me, ex)
+                DXMessageBox.Show(ex.Message, "Error Eliminando")
             End Try
         Else
             EliminaLineaDbContext(tsgc)
@@ -354,6 +355,7 @@ Partial Public MustInherit Class tsUserControl
                             Me.RefrescaUC(False, False)
                         Catch ex As Exception
                             If DelegadoErrorNoControlado IsNot Nothing Then DelegadoErrorNoControlado.Invoke(Me, ex)
+                            DXMessageBox.Show(ex.Message, "Error Eliminando")
                         End Try
                     End If
                 Else
@@ -417,6 +419,8 @@ Partial Public MustInherit Class tsUserControl
                 Next
             End If
         Catch ex As Exception
+            ' Validation, switched off while the screen reloads after a deletion, is on again.
+            ValidarControles = True
             If DelegadoErrorNoControlado IsNot Nothing Then DelegadoErrorNoControlado.Invoke(Me, ex)
             DXMessageBox.Show(ex.Message & " " & ex.StackTrace, "Error")
         End Try

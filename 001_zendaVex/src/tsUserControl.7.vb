@@ -167,7 +167,8 @@ Partial Public MustInherit Class tsUserControl
 
 
             Catch ex As Exception
-                Console.WriteLine(ex.Message)
+                If DelegadoErrorNoControlado IsNot Nothing Then DelegadoErrorNoControlado.Invoke(Me, ex)
+                DevExpress.Xpf.Core.DXMessageBox.Show(ex.Message, "Error Exportando")
             End Try
 
 
@@ -196,8 +197,7 @@ Partial Public MustInherit Class tsUserControl
                     OrElse t = GetType(DevExpress.Xpf.Editors.DateEdit) OrElse t = GetType(DevExpress.Xpf.Editors.ComboBoxEdit) OrElse t = GetType(DevExpress.Xpf.Grid.LookUp.LookUpEdit) Then
                 Dim bexp = be.GetBindingExpression(DevExpress.Xpf.Editors.BaseEdit.EditValueProperty)
                 If Configuracion.ComportamientoValidacion = DevExpress.Xpf.Editors.Validation.InvalidValueBehavior.WaitForValidValue Then
-                    be.DoValidate()
-                    If bexp IsNot Nothing AndAlso bexp.IsDirty = True Then
+                    If be.DoValidate() AndAlso bexp IsNot Nothing AndAlso bexp.IsDirty = True Then
                         bexp.UpdateSource()
                     End If
                 Else

@@ -265,9 +265,12 @@ Inherits UserControl
             End If
 
         Catch ex As Exception
-            ' Unlike LanzaEjecutaAccion, failures here are only written to Debug output; the user
-            ' sees no message.
-            Debug.Write(ex.Message)
+            ' As in LanzaEjecutaAccion, errors go to the unhandled-error delegate when one is set,
+            ' and a message box is always shown.
+            If Not DelegadoErrorNoControlado Is Nothing Then
+                DelegadoErrorNoControlado.Invoke(Me, ex)
+            End If
+            DevExpress.Xpf.Core.DXMessageBox.Show("Error en LanzaImprimirPlantilla " & ex.Message, "Error")
         End Try
     End Sub
 

@@ -90,6 +90,7 @@ namespace DevExpress.Xpf.Grid
         public void CommitEditing() { }
         public void MoveNextRow() { }
         public bool IsRowSelected(int rowHandle) => false;
+        public bool IsEditing { get; }
     }
     public class GridViewBase : DataViewBase
     {

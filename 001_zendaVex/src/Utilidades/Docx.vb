@@ -43,8 +43,11 @@ Public Class Docx
 
                     ' Each block reads the template from a new stream positioned at its start.
                     DOC = New System.IO.MemoryStream(Plantilla)
-                    Combinar(DOC, tabla, fs, RegInicial, RegFinal, DocumentFormat.OpenXml)
-                    fs.Close()
+                    Try
+                        Combinar(DOC, tabla, fs, RegInicial, RegFinal, DocumentFormat.OpenXml)
+                    Finally
+                        fs.Close()
+                    End Try
                     ' Collecting between blocks frees the previous document server's memory before
                     ' the next merge.
                     GC.Collect()
@@ -64,6 +67,11 @@ Public Class Docx
                 ResultadoPDF = zaldeZo.pdf.UnePdfsITS(FicherosPDF)
 
                 CombinaDocx = ResultadoPDF.ToArray
+                ' The temporary files are not needed once joined.
+                For BlqActual = 0 To NumBloques
+                    File.Delete(FicherosDOCX(BlqActual))
+                    File.Delete(FicherosPDF(BlqActual))
+                Next
             Else
 
                 Dim Fichero As String
@@ -73,10 +81,13 @@ Public Class Docx
                 Dim fs As New System.IO.FileStream(Fichero, System.IO.FileMode.CreateNew, System.IO.FileAccess.Write)
 
 
-                Combinar(New System.IO.MemoryStream(Plantilla), tabla, fs, 0, tabla.Rows.Count, DocumentFormat.OpenXml)
-
-                fs.Close()
+                Try
+                    Combinar(New System.IO.MemoryStream(Plantilla), tabla, fs, 0, tabla.Rows.Count - 1, DocumentFormat.OpenXml)
+                Finally
+                    fs.Close()
+                End Try
                 CombinaDocx = File.ReadAllBytes(Fichero)
+                File.Delete(Fichero)
 
             End If
 
@@ -138,9 +149,12 @@ Public Class Docx
             Dim stream__1 As New FileStream(FicheroDestino, FileMode.Create, FileAccess.Write)
 
             ' Export the document to the Pdf format.
-            docServer.ExportToPdf(stream__1)
-            stream__1.Close()
-            docServer.Dispose()
+            Try
+                docServer.ExportToPdf(stream__1)
+            Finally
+                stream__1.Close()
+                docServer.Dispose()
+            End Try
 
             GC.Collect()
             GC.WaitForPendingFinalizers()

@@ -18,14 +18,11 @@ Public Class Pdf
     ''' </summary>
     Public Shared Sub DocumentoApdf(DocumentoOrigen As String, TipoDocumentoOrigen As DocumentFormat, PdfDestino As String)
         Try
-            Dim docServer As New RichEditDocumentServer
-            Dim stream1 As New FileStream(DocumentoOrigen, FileMode.Open, FileAccess.Read)
-            Dim stream2 As New FileStream(PdfDestino, FileMode.Create, FileAccess.ReadWrite)
+            Using stream1 As New FileStream(DocumentoOrigen, FileMode.Open, FileAccess.Read), stream2 As New FileStream(PdfDestino, FileMode.Create, FileAccess.ReadWrite)
 
-            DocumentoApdf(stream1, TipoDocumentoOrigen, stream2)
+                DocumentoApdf(stream1, TipoDocumentoOrigen, stream2)
 
-            stream2.Close()
-            stream1.Close()
+            End Using
 
         Catch ex As Exception
             Throw New Exception(ex.Message, ex)
