@@ -50,13 +50,14 @@ namespace OcrBinaryDeployment
                 __temp_path = path;
             }
 
-            // Deployment errors are swallowed, so the returned folder may be incomplete.
+            // A deployment error is passed on to the caller rather than an incomplete folder.
             try
             {
                 DeployFromZipToPath(path);
             }
             catch (Exception)
             {
+                throw;
             }
 
             return path;
@@ -68,7 +69,7 @@ namespace OcrBinaryDeployment
         /// </summary>
         public static void DeployFromZipToPath(string mypath, string zipname = "zipdata.zip", bool overwrite = false)
         {
-			lock (__temp_path)
+			lock (deployLock)
         	{
 				// Each folder is unpacked once per process. The folder is recorded only after
 				// every entry has been extracted, so a throw leaves it to be tried again on the
@@ -127,8 +128,8 @@ namespace OcrBinaryDeployment
 							continue;
 						}
 					}
+				deployed.Add(mypath);
 				}
-			deployed.Add(mypath);
         }
 
         /// <summary>
@@ -170,7 +171,7 @@ namespace OcrBinaryDeployment
                 }
 
             }
-            deployed.Add(path);
+            lock (deployLock) { deployed.Add(path); }
         }
 
         private static string[] GetAllResources()
@@ -199,6 +200,8 @@ namespace OcrBinaryDeployment
         }
 
         static HashSet<string> deployed = new HashSet<string>();
+        // Guards deployed and the unpacking; __temp_path is reassigned, so it cannot be the lock.
+        private static readonly object deployLock = new object();
 
         public static string TempPath(string version)
         {
