@@ -85,16 +85,20 @@ namespace IronOcr
             {
                 return ReadPdf(ImageFilePath);
             }
-            // Any exception in this block becomes the same "invalid path" exception, including one
-            // thrown while reading an image that loaded successfully.
+            // Only a file that does not load as an image gives the "invalid path" exception; an
+            // error while reading the loaded image reaches the caller as it is.
+            Bitmap image;
             try
             {
-                Bitmap image = (Bitmap)Bitmap.FromFile(ImageFilePath);
-                return Read(image);
+                image = (Bitmap)Bitmap.FromFile(ImageFilePath);
             }
-            catch
+            catch (Exception E)
             {
-                throw new Exception(ImageFilePath + "不是有效的图像文件路径。 请查看文档。");
+                throw new Exception(ImageFilePath + "不是有效的图像文件路径。 请查看文档。", E);
+            }
+            using (image)
+            {
+                return Read(image);
             }
         }
 
@@ -132,7 +136,9 @@ namespace IronOcr
                 }
             }
             // Null bitmaps are removed. At most four pages are read at once.
-            return ReadMultiThreaded(ImagesCollection.Where(x => x != null), 4);
+            var Result = ReadMultiThreaded(ImagesCollection.Where(x => x != null), 4);
+            ImagesCollection.ForEach(x => x?.Dispose());
+            return Result;
         }
 
         /// <summary>
@@ -260,9 +266,8 @@ namespace IronOcr
 
         internal static IEnumerable<System.Drawing.Image> FindImagesInPDF(byte[] PdfBinaryData, IEnumerable<int> PageRange)
         {
-            // The file name uses the array's hash code, which comes from the array instance and
-            // not its content. Two arrays with equal bytes can therefore get different files.
-            var temp_path = Path.Combine(Path.GetTempPath(), "IronOcr/", Convert.ToString(PdfBinaryData.GetHashCode()) + ".pdf");
+            // Each call writes its own file, named by a new Guid, and deletes it once read.
+            var temp_path = Path.Combine(Path.GetTempPath(), "IronOcr/", Guid.NewGuid().ToString("N") + ".pdf");
             try
             {
                 // If the IronOcr subfolder cannot be created, the file is written directly into
@@ -274,7 +279,7 @@ namespace IronOcr
                 }
                 catch
                 {
-                    temp_path = Path.Combine(Path.GetTempPath(), Convert.ToString(PdfBinaryData.GetHashCode()) + ".pdf");
+                    temp_path = Path.Combine(Path.GetTempPath(), Path.GetFileName(temp_path));
                 }
                 File.WriteAllBytes(temp_path, PdfBinaryData);
             }
@@ -284,7 +289,14 @@ namespace IronOcr
                                             "阅读功能在使用 PDF 字节数组时需要中间文件位置，它被称为 PDFium 托管代码 https://code.example/pdfium-net", E);
             }
             // Rendering always works from a file path, so byte input must first land on disk.
-            return FindImagesInPDF(temp_path, PageRange);
+            try
+            {
+                return FindImagesInPDF(temp_path, PageRange);
+            }
+            finally
+            {
+                File.Delete(temp_path);
+            }
         }
 
 
@@ -336,8 +348,10 @@ namespace IronOcr
         /// <returns><see cref="OcrResult"/></returns>			
         public OcrResult Read(string ImageFilePath, Rectangle CropArea)
         {
-            Bitmap image = (Bitmap)Bitmap.FromFile(ImageFilePath);
-            return Read((Bitmap)image, CropArea);
+            using (Bitmap image = (Bitmap)Bitmap.FromFile(ImageFilePath))
+            {
+                return Read((Bitmap)image, CropArea);
+            }
         }
         /// <summary>
         /// 获取一个 <see cref="IronOcr.OcrResult" /> 表示由图像文件路径指定的图像扫描 <see cref="IronOcr.AdvancedOcr" /> 的结果。
@@ -483,11 +497,13 @@ namespace IronOcr
             // though pages finish in any order. For example, a 3-frame TIFF followed by a single
             // image gives pages 1, 2, 3 and 4.
             List<Tuple<int, Bitmap>> ImageFrames = new List<Tuple<int, Bitmap>>();
+            List<Bitmap> Originals = new List<Bitmap>();
             int i = 0;
             // The input sequence is enumerated only here, one item at a time. Lazy selects that
             // open files therefore load them serially, before any thread starts.
             foreach (var x in Bitmaps)
             {
+                Originals.Add(x);
                 foreach (var image in FlipPages(x).Where(im => im != null))
                 {
                     ImageFrames.Add(new Tuple<int, Bitmap>(++i, image));
@@ -558,8 +574,8 @@ namespace IronOcr
                     page.Barcodes = IronBarCodeScanner(image);
                 }
                 // An engine is requested per page inside the parallel body, not once per call.
-                var tesseractEngine = ReadOcr(image);
-                var tesseractPage = tesseractEngine.Process(image);
+                using var tesseractEngine = ReadOcr(image);
+                using var tesseractPage = tesseractEngine.Process(image);
                 // Tesseract's boxes are in pixels of the enlarged image; Px gives them in the image's own.
                 float enlargement = Enlargement(image);
                 int Px(int value) => (int)Math.Round(value / enlargement);
@@ -568,7 +584,7 @@ namespace IronOcr
                 page.HOCROutput = Regex.Replace(tesseractPage.GetHOCRText(0), @"(?<=bbox[ \d]* )\d+", m => Px(int.Parse(m.Value)).ToString());
                 page.BlockText = tesseractPage.GetText();
                 page.PageNumber = imageTuple.Item1;
-                var resultIter = tesseractPage.GetIterator();
+                using var resultIter = tesseractPage.GetIterator();
                 resultIter.Begin();
                 page.Lines = new List<OcrResult.OcrPage.OcrLine>();
                 page.Result = Result;
@@ -619,6 +635,10 @@ namespace IronOcr
                 {
                     image.Dispose();
                 }
+                // The frame copy FlipPages made is released too; a caller's bitmap, which FlipPages
+                // returns when it cannot count the frames, is not.
+                if (!Originals.Contains(imageTuple.Item2))
+                    imageTuple.Item2.Dispose();
                 // List<T> is not thread-safe, so concurrent pages are added under this lock. They
                 // arrive in completion order and are sorted by PageNumber after the loop.
                 lock (Result.Pages)

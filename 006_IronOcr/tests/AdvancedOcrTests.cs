@@ -94,6 +94,21 @@ public class AdvancedOcrTests : IDisposable
         Assert.Contains("ocrx_word", page.HOCROutput);
     }
 
+    // A language whose data no assembly carries, so Tesseract cannot start for it.
+    private class Unpacked : IronOcr.Languages.IOcrLanguagePack
+    {
+        public override string LanguageCode => "deu";
+    }
+
+    [Fact]
+    public void OcrErrorOnAValidImageFileReachesTheCallerAsItIs()
+    {
+        var path = Save(Draw("HELLO"), "a.png", ImageFormat.Png);
+        var error = Assert.ThrowsAny<Exception>(() => new AdvancedOcr { Language = new Unpacked() }.Read(path));
+
+        Assert.IsType<Tesseract.TesseractException>(error.GetBaseException());
+    }
+
     [Fact]
     public void WordBoxOfAnEnlargedImageFileIsWhereTheWordWasDrawn()
     {
