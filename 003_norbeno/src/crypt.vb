@@ -177,6 +177,10 @@ Public Class crypt
 
             ' Calcular el carácter transformado
             Jck = ((Js - 1) + Sentido * (Jct + Jp) + 2 * Lcj) Mod Lcj + 1
+            ' A key of 11 or more digits can leave x1_, and so Jct, negative even after the
+            ' correction above; the index is then brought back into 1 to Lcj. An index already in
+            ' that range is left as it was, so what such keys ciphered before is read the same.
+            If Jck < 1 Then Jck = Jck + Lcj
             ' Jo_ is the plaintext index in both directions, so Jp evolves identically when
             ' encrypting and decrypting.
             If Sentido > 0 Then Jo_ = Js Else Jo_ = Jck
@@ -369,6 +373,8 @@ Public Class crypt
     ''' <returns>Número de bytes escritos en streamDestino</returns>
     ''' <remarks>Una vez realizada la encriptación o desencriptación se deja el Position en último byte</remarks>
     Public Shared Function AES(streamOrigen As System.IO.Stream, encriptar As Boolean, clave() As Byte, IV() As Byte, streamDestino As System.IO.Stream, Optional padding As PaddingMode = PaddingMode.PKCS7) As Long
+        Dim AlgorithmAES As System.Security.Cryptography.AesCryptoServiceProvider = Nothing
+        Dim crypto As System.Security.Cryptography.ICryptoTransform = Nothing
         Try
             If streamOrigen Is Nothing Then Throw New System.Exception("'streamOrigen' es Nothing.")
             If clave Is Nothing Then Throw New System.Exception("'clave' es Nothing.")
@@ -376,7 +382,7 @@ Public Class crypt
             If streamDestino Is Nothing Then Throw New System.Exception("'streamDestino' es Nothing.")
 
             ' Set up the crypto provider.
-            Dim AlgorithmAES As New System.Security.Cryptography.AesCryptoServiceProvider
+            AlgorithmAES = New System.Security.Cryptography.AesCryptoServiceProvider
             AlgorithmAES.Padding = padding
             ' Mode is always CBC. The key length alone selects AES-128, 192 or 256.
             AlgorithmAES.Mode = System.Security.Cryptography.CipherMode.CBC
@@ -384,7 +390,6 @@ Public Class crypt
             AlgorithmAES.IV = IV
 
             ' Determina si encripta o desencripta
-            Dim crypto As System.Security.Cryptography.ICryptoTransform
             If encriptar = True Then
                 crypto = AlgorithmAES.CreateEncryptor()
             Else
@@ -421,6 +426,10 @@ Public Class crypt
             ' Every failure, including the Nothing checks, is rethrown with a prefixed message and
             ' the original as InnerException.
             Throw New System.Exception("Calculando AES." & vbCrLf & ex.Message, ex)
+        Finally
+            ' The CryptoStream is not disposed, as that would close streamDestino.
+            If crypto IsNot Nothing Then crypto.Dispose()
+            If AlgorithmAES IsNot Nothing Then AlgorithmAES.Dispose()
         End Try
     End Function
 
@@ -450,6 +459,8 @@ Public Class crypt
     ''' <returns></returns>
     ''' <remarks>Una vez realizada la encriptación o desencriptación se deja el Position en último byte</remarks>
     Public Shared Function TripleDES(streamOrigen As System.IO.Stream, encriptar As Boolean, clave() As Byte, IV() As Byte, streamDestino As System.IO.Stream, Optional padding As System.Security.Cryptography.PaddingMode = System.Security.Cryptography.PaddingMode.PKCS7) As Long
+        Dim AlgorithmDES As System.Security.Cryptography.TripleDESCryptoServiceProvider = Nothing
+        Dim crypto As System.Security.Cryptography.ICryptoTransform = Nothing
         Try
             If streamOrigen Is Nothing Then Throw New System.Exception("'streamOrigen' es Nothing.")
             If clave Is Nothing Then Throw New System.Exception("'clave' es Nothing.")
@@ -457,7 +468,7 @@ Public Class crypt
             If streamDestino Is Nothing Then Throw New System.Exception("'streamDestino' es Nothing.")
 
             ' Set up the crypto provider.
-            Dim AlgorithmDES As New System.Security.Cryptography.TripleDESCryptoServiceProvider
+            AlgorithmDES = New System.Security.Cryptography.TripleDESCryptoServiceProvider
             AlgorithmDES.Padding = padding
             ' As with AES, the mode is always CBC.
             AlgorithmDES.Mode = System.Security.Cryptography.CipherMode.CBC
@@ -465,7 +476,6 @@ Public Class crypt
             AlgorithmDES.IV = IV
 
             ' Determina si encripta o desencripta
-            Dim crypto As System.Security.Cryptography.ICryptoTransform
             If encriptar = True Then
                 crypto = AlgorithmDES.CreateEncryptor()
             Else
@@ -493,6 +503,10 @@ Public Class crypt
             Return finPosRelleno - iniPosRelleno
         Catch ex As Exception
             Throw New System.Exception("Calculando TripleDES." & vbCrLf & ex.Message, ex)
+        Finally
+            ' As in AES, the CryptoStream is not disposed, as that would close streamDestino.
+            If crypto IsNot Nothing Then crypto.Dispose()
+            If AlgorithmDES IsNot Nothing Then AlgorithmDES.Dispose()
         End Try
     End Function
 

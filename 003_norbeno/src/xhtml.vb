@@ -11,9 +11,9 @@ Public Class xhtml
 
     Public Shared Sub CrearXHTML(ByVal FicheroPlantilla As String, ByVal FicheroDestino As String, _
                                  ByVal Bloques() As BloquesXHTML)
-        Dim tr As TextReader = IO.File.OpenText(FicheroPlantilla)
-        xhtml.CrearXHTML(tr, FicheroDestino, Bloques)
-        tr.Close()
+        Using tr As TextReader = IO.File.OpenText(FicheroPlantilla)
+            xhtml.CrearXHTML(tr, FicheroDestino, Bloques)
+        End Using
     End Sub
 
     ''' <summary>
@@ -24,7 +24,7 @@ Public Class xhtml
     ''' </summary>
     Public Shared Sub CrearXHTML(ByVal tr As TextReader, ByVal FicheroDestino As String, _
                                  ByVal Bloques() As BloquesXHTML)
-        Dim tw As TextWriter
+        Dim tw As TextWriter = Nothing
         Dim Textos As Hashtable
         Dim b As BloquesXHTML
 
@@ -38,7 +38,9 @@ Public Class xhtml
             Dim ini As String = ""
             Do Until l.Contains("<!--TSL4:#")
                 ini &= l
-                l = tr.ReadLine & vbCrLf
+                l = tr.ReadLine
+                If l Is Nothing Then Throw New Exception("La plantilla no tiene ningún bloque <!--TSL4:#")
+                l &= vbCrLf
             Loop
             tw.Write(ini)
             Dim x As String
@@ -50,7 +52,9 @@ Public Class xhtml
                 Dim p As String = ""
                 Do
                     p &= l
-                    l = tr.ReadLine & vbCrLf
+                    l = tr.ReadLine
+                    If l Is Nothing Then Throw New Exception("El bloque " & x & " no tiene la línea <!--TSL4:FIN-#")
+                    l &= vbCrLf
                 Loop Until l.Contains("<!--TSL4:FIN-#")
                 p &= l
 
@@ -91,6 +95,8 @@ Public Class xhtml
             tw.Close()
         Catch ex As Exception
             Throw New Exception(ex.Message)
+        Finally
+            If tw IsNot Nothing Then tw.Close()
         End Try
 
     End Sub

@@ -12,6 +12,15 @@ Public Class CryptTests
     End Sub
 
     <Fact>
+    Public Sub FEncS_ClaveDeDoceDigitosCifraYDescifra()
+        ' Con esta clave el generador queda negativo y el índice salía del alfabeto.
+        Dim cifrado As String = crypt.FEncS("Hola Mundo 2024", "[AN] ", "[AN] ", 318699999271)
+        Assert.Equal("Hola Mundo 2024", crypt.FEncS(cifrado, "[AN] ", "[AN] ", -318699999271))
+        ' Una clave larga que ya cifraba sigue dando el mismo texto.
+        Assert.Equal("F97ry DFYGXvvcs", crypt.FEncS("Hola Mundo 2024", "[AN] ", "[AN] ", 102699999991))
+    End Sub
+
+    <Fact>
     Public Sub FEncS_ExpandeEtiquetasDelPrincipio()
         Assert.Equal("0123456789ABCDEFGHIJKLMNOPQRSTUVWXYZxy[N]", crypt.FEncS("[N][AM]xy[N]", "", "", 0))
     End Sub

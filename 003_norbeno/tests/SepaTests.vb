@@ -46,9 +46,26 @@ Public Class SepaTests
             Assert.Equal({"30.3", "5.01"}, bloques.Select(Function(b) b.Element(Pain008 + "CtrlSum").Value).ToArray)
             Assert.Equal("true", bloques(1).Element(Pain008 + "BtchBookg").Value)
             Assert.Equal("ES30001A58818501", bloques(1).Element(Pain008 + "CdtrSchmeId").Descendants(Pain008 + "Id").Last.Value)
+            ' Cada bloque lleva su propio identificador.
+            Assert.Equal(2, bloques.Select(Function(b) b.Element(Pain008 + "PmtInfId").Value).Distinct.Count)
+            ' Sin identificación del deudor no se escribe su Id.
+            Assert.Empty(x.Descendants(Pain008 + "Dbtr").Elements(Pain008 + "Id"))
 
             Dim ex = Assert.Throws(Of Exception)(Sub() norbeno.SEPA1914xml.Utilidades.GeneraFichero19_14xml(datos, t.Fichero("q.xml"), Sobreescribir:=False))
             Assert.Contains("existente", ex.Message)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Fichero19_14_SumasDeLosImportesRedondeados()
+        Dim datos As New DatosFichero With {.ReferenciaIdentificativa = "REF2", .FechaCargo = #2024-03-05#,
+                                            .Presentador = New DatosAcreedor With {.Nombre = "Presentador", .NIF = "B12345674", .Sufijo = "000"}}
+        datos.Acreedores.Add(Acreedor("B12345674", 10.125, 10.125))
+        Using t As New CarpetaTemporal
+            norbeno.SEPA1914xml.Utilidades.GeneraFichero19_14xml(datos, t.Fichero("r.xml"))
+            Dim x As XDocument = XDocument.Load(t.Fichero("r.xml"))
+            Assert.Equal({"10.13", "10.13"}, x.Descendants(Pain008 + "InstdAmt").Select(Function(e) e.Value).ToArray)
+            Assert.Equal({"20.26", "20.26"}, x.Descendants(Pain008 + "CtrlSum").Select(Function(e) e.Value).ToArray)
         End Using
     End Sub
 

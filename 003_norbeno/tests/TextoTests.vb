@@ -33,6 +33,14 @@ Public Class TextoTests
     End Sub
 
     <Fact>
+    Public Sub TelefonoMovil_ConPrefijoMiraElDigitoSiguiente()
+        Assert.True("+34612345678".EsNumeroTelefonoMovilEspañolValido)
+        Assert.True("34712345678".EsNumeroTelefonoMovilEspañolValido)
+        Assert.False("34912345678".EsNumeroTelefonoMovilEspañolValido)
+        Assert.False("+34912345678".EsNumeroTelefonoMovilEspañolValido)
+    End Sub
+
+    <Fact>
     Public Sub CargaConfiguracion_LeeElFicheroYFijaSuCarpeta()
         Using t As New CarpetaTemporal
             File.WriteAllText(t.Fichero("conf.xml"),

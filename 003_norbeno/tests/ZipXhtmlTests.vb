@@ -1,4 +1,5 @@
 Imports System.IO.Compression
+Imports System.Threading.Tasks
 Imports norbeno
 
 Public Class ZipXhtmlTests
@@ -52,6 +53,18 @@ Public Class ZipXhtmlTests
             Dim lineas As String() = File.ReadAllLines(t.Fichero("r.xhtml")).Where(Function(l) Not l.StartsWith("<!--")).ToArray
             ' Un parámetro sin valor ($001 del último bloque) queda en cuatro espacios.
             Assert.Equal({"<html>", "<p>a-b</p>", "<i>fin</i>", "<p>    -c</p>", "</html>"}, lineas)
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData("<html>" & vbCrLf & "<p>sin bloques</p>")>
+    <InlineData("<html>" & vbCrLf & "<!--TSL4:#FILA#-->" & vbCrLf & "<p>$001</p>")>
+    Public Sub CrearXHTML_PlantillaSinMarcaDeBloqueOSinCierreDaError(Plantilla As String)
+        Using t As New CarpetaTemporal
+            ' Si la lectura siguiera tras el final no acabaría nunca: se espera con un límite.
+            Dim tarea As Task = Task.Run(Sub() xhtml.CrearXHTML(Encoding.UTF8.GetBytes(Plantilla), t.Fichero("r.xhtml"), {}))
+            Dim ex = Assert.Throws(Of AggregateException)(Function() tarea.Wait(TimeSpan.FromSeconds(10)))
+            Assert.Contains("<!--TSL4:", ex.InnerException.Message)
         End Using
     End Sub
 

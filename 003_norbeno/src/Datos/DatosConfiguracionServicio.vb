@@ -20,10 +20,10 @@ Namespace Datos
 
         ' An empty or Nothing DllProcesos skips the lookup, because VB treats Nothing as equal to
         ' "".
-        If DllProcesos <> "" And File.Exists(DllProcesos) Then
+        If DllProcesos <> "" AndAlso File.Exists(Path.Combine(Application.StartupPath, DllProcesos)) Then
             Try
                 ' Any load failure is swallowed, and Version keeps the value read from the file.
-                Dim asm As Assembly = Assembly.LoadFrom(Application.StartupPath & "\" & DllProcesos)
+                Dim asm As Assembly = Assembly.LoadFrom(Path.Combine(Application.StartupPath, DllProcesos))
                 DatosConfiguracionServicio.Version = asm.GetName.Version.ToString
             Catch
             End Try

@@ -80,18 +80,17 @@ Public Module StringExtensions
 
         Dim ret As Boolean = True
 
-        ' 9 digits must start with 6 or 7. With a 34 or +34 prefix, only the prefix is checked,
-        ' not the digit after it.
+        ' 9 digits must start with 6 or 7. With a 34 or +34 prefix, so must the digit after it.
         If Telefono.Length = 9 Then
             If Not (Telefono.StartsWith("6") Or Telefono.StartsWith("7")) Then
                 ret = False
             End If
         ElseIf Telefono.Length = 11 Then
-            If Not (Telefono.StartsWith("34")) Then
+            If Not (Telefono.StartsWith("346") Or Telefono.StartsWith("347")) Then
                 ret = False
             End If
         ElseIf Telefono.Length = 12 Then
-            If Not (Telefono.StartsWith("+34")) Then
+            If Not (Telefono.StartsWith("+346") Or Telefono.StartsWith("+347")) Then
                 ret = False
             End If
         Else
@@ -121,8 +120,7 @@ Public Module StringExtensions
         Dim ret As Boolean = True
 
         If Telefono.Length = 9 Then
-            ' 9 digits may start with 6, 7, 8 or 9. Prefixed forms are checked as in the mobile
-            ' version.
+            ' 9 digits may start with 6, 7, 8 or 9. Prefixed forms have only their prefix checked.
             If Not (Telefono.StartsWith("6") Or Telefono.StartsWith("7") Or Telefono.StartsWith("8") Or Telefono.StartsWith("9")) Then
                 ret = False
             End If

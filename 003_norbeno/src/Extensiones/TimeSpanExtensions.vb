@@ -12,9 +12,9 @@ Public Module TimeSpanExtensions
         If ts.Value.Ticks = 0 Then
             Return "00:00"
         End If
-        If ts.Value.TotalMinutes < 0 Then
+        If ts.Value.TotalMinutes <= -1 Then
             ' TotalHours is truncated and minutes use Abs: -90 minutes gives "-01:30". Seconds are
-            ' dropped.
+            ' dropped, so less than a minute below zero gives "00:00".
             Return "-" & Fix(Math.Abs(ts.Value.TotalHours)).ToString.PadLeft(2, "0") & ":" & Math.Abs(ts.Value.Minutes).ToString.PadLeft(2, "0")
         Else
             Return Fix(Math.Abs(ts.Value.TotalHours)).ToString.PadLeft(2, "0") & ":" & Math.Abs(ts.Value.Minutes).ToString.PadLeft(2, "0")

@@ -27,9 +27,8 @@ Namespace SEPA1914xml
                 ' Cabecera del fichero
                 miD.CstmrDrctDbtInitn.GrpHdr = New SEPA_1914XML.GroupHeader39
                 miD.CstmrDrctDbtInitn.GrpHdr.MsgId = Datos.ReferenciaIdentificativa.ToString
-                ' The value is rebuilt as yyyy-MM-dd text from the collection date, so its time
-                ' part is midnight. For example, month 3 becomes "03".
-                miD.CstmrDrctDbtInitn.GrpHdr.CreDtTm = CDate(Datos.FechaCargo.Year.ToString & "-" & Datos.FechaCargo.Month.ToString.PadLeft(2, "0") & "-" & Datos.FechaCargo.Day.ToString.PadLeft(2, "0"))
+                ' The time the file is created, to the second.
+                miD.CstmrDrctDbtInitn.GrpHdr.CreDtTm = CDate(Now.ToString("s"))
 
                 ' The header CtrlSum itself is only filled in after every block has been added to
                 ' the running total.
@@ -54,17 +53,20 @@ Namespace SEPA1914xml
                 For Each AcreedorActivo In Datos.Acreedores
                     oPaymentInstructionInformation = New SEPA_1914XML.PaymentInstructionInformation4
                     ' The id is built from the presenter's NIF with the fixed suffix "000",
-                    ' followed by the file reference.
+                    ' followed by the file reference and, from the second block on, the block's
+                    ' number, so that each block's id is unique.
                     oPaymentInstructionInformation.PmtInfId = Bancos.Genericas.CalcularIdentificadorSEPA(Datos.Presentador.NIF, "ES", "000") & "-" & Datos.ReferenciaIdentificativa.ToString
+                    If tablaOrdenantes.Count > 0 Then oPaymentInstructionInformation.PmtInfId &= "-" & (tablaOrdenantes.Count + 1).ToString
 
                     oPaymentInstructionInformation.PmtMtd = PaymentMethod2Code.DD
                     oPaymentInstructionInformation.BtchBookg = True
                     oPaymentInstructionInformation.BtchBookgSpecified = True
                     ' NbOfTxs is a String, and the Integer count is converted to text implicitly.
                     oPaymentInstructionInformation.NbOfTxs = AcreedorActivo.DatosRecibo.Count
+                    ' The sum of the amounts as each is written, rounded one by one.
                     ' MidpointRounding.AwayFromZero rounds 12.345 to 12.35, where the default
                     ' banker's rounding would give 12.34.
-                    oPaymentInstructionInformation.CtrlSum = Math.Round(AcreedorActivo.DatosRecibo.Sum(Function(x) x.Importe), 2, MidpointRounding.AwayFromZero)
+                    oPaymentInstructionInformation.CtrlSum = Math.Round(AcreedorActivo.DatosRecibo.Sum(Function(x) Math.Round(x.Importe, 2, MidpointRounding.AwayFromZero)), 2, MidpointRounding.AwayFromZero)
                     oPaymentInstructionInformation.CtrlSumSpecified = True
 
                     ' These totals span all creditors and feed the header. The header sum is the
@@ -121,8 +123,7 @@ Namespace SEPA1914xml
                         ' Now is read again for each receipt. The counter is padded to four
                         ' digits, so 7 becomes "0007".
                         oDirectDebitTransactionInformation.PmtId = New SEPA_1914XML.PaymentIdentification1 With {.InstrId = Now.ToString("yyyyMMddhhmmss") & "-" & Contador.ToString.PadLeft(4, "0"), .EndToEndId = ReciboActivo.CodigoReferencia}
-                        ' Each amount is rounded on its own, separately from the block CtrlSum,
-                        ' which was rounded from the unrounded sum.
+                        ' Each amount is rounded on its own, as in the block CtrlSum.
                         oDirectDebitTransactionInformation.InstdAmt = New SEPA_1914XML.ActiveOrHistoricCurrencyAndAmount With {.Ccy = "EUR", .Value = Math.Round(ReciboActivo.Importe, 2, MidpointRounding.AwayFromZero)}
                         ' DtOfSgntrSpecified is True, so the mandate signature date is always
                         ' written.
@@ -161,13 +162,14 @@ Namespace SEPA1914xml
                         temp11.Item = "CORE"
                         temp11.ItemElementName = ItemChoiceType1.Cd
                         temp10(0) = New SEPA_1914XML.GenericPersonIdentification1
-                        ' With no debtor identification the Id stays unset, but the scheme name is
-                        ' still attached.
+                        ' With no debtor identification the debtor's Id is left out, as it would
+                        ' carry the scheme name without the mandatory id.
                         If ReciboActivo.IdentificacionDeudor <> "" Then
                             temp10(0).Id = Bancos.Genericas.CalcularIdentificadorSEPA(ReciboActivo.IdentificacionDeudor, "ES", AcreedorActivo.Sufijo)
                         End If
                         temp10(0).SchmeNm = temp11
                         oDirectDebitTransactionInformation.Dbtr.Id.Item = New SEPA_1914XML.PersonIdentification5 With {.Othr = temp10}
+                        If ReciboActivo.IdentificacionDeudor = "" Then oDirectDebitTransactionInformation.Dbtr.Id = Nothing
 
                         oDirectDebitTransactionInformation.DbtrAcct = New SEPA_1914XML.CashAccount16
                         oDirectDebitTransactionInformation.DbtrAcct.Id = New SEPA_1914XML.AccountIdentification4Choice With {.Item = ReciboActivo.CuentaAdeudo.IBAN}
