@@ -26,8 +26,7 @@ Public Class SepaTests
 
     <Fact>
     Public Sub Fichero19_14_CuentaSumaYBloquesConSusTotales()
-        Dim datos As New DatosFichero With {.ReferenciaIdentificativa = "REF1", .FechaCargo = #2024-03-05#,
-                                            .Presentador = New DatosAcreedor With {.Nombre = "Presentador", .NIF = "B12345674", .Sufijo = "000"}}
+        Dim datos As DatosFichero = Fichero19_14("REF1")
         datos.Acreedores.Add(Acreedor("B12345674", 10.1, 20.2))
         datos.Acreedores.Add(Acreedor("A58818501", 5, 0.01))
         Using t As New CarpetaTemporal
@@ -58,8 +57,7 @@ Public Class SepaTests
 
     <Fact>
     Public Sub Fichero19_14_SumasDeLosImportesRedondeados()
-        Dim datos As New DatosFichero With {.ReferenciaIdentificativa = "REF2", .FechaCargo = #2024-03-05#,
-                                            .Presentador = New DatosAcreedor With {.Nombre = "Presentador", .NIF = "B12345674", .Sufijo = "000"}}
+        Dim datos As DatosFichero = Fichero19_14("REF2")
         datos.Acreedores.Add(Acreedor("B12345674", 10.125, 10.125))
         Using t As New CarpetaTemporal
             norbeno.SEPA1914xml.Utilidades.GeneraFichero19_14xml(datos, t.Fichero("r.xml"))
@@ -68,6 +66,11 @@ Public Class SepaTests
             Assert.Equal({"20.26", "20.26"}, x.Descendants(Pain008 + "CtrlSum").Select(Function(e) e.Value).ToArray)
         End Using
     End Sub
+
+    Private Shared Function Fichero19_14(Referencia As String) As DatosFichero
+        Return New DatosFichero With {.ReferenciaIdentificativa = Referencia, .FechaCargo = #2024-03-05#,
+                                      .Presentador = New DatosAcreedor With {.Nombre = "Presentador", .NIF = "B12345674", .Sufijo = "000"}}
+    End Function
 
     Private Shared Function Beneficiario(Nombre As String, Importe As Double, Optional IBAN As String = "ES7921000813610123456789") As Beneficiario
         Return New Beneficiario With {.NOMBRE = Nombre, .ImporteTransferencia = Importe, .IBAN = IBAN, .IdentificacionPago = "P-" & Nombre}
