@@ -2,9 +2,8 @@ using System;
 using System.IO;
 using System.Reflection;
 using System.Collections.Generic;
-using System.Linq;
 using Ionic.Zip;
-using global::System.Threading;
+using System.Threading;
 
 namespace OcrBinaryDeployment
 {
@@ -51,14 +50,7 @@ namespace OcrBinaryDeployment
             }
 
             // A deployment error is passed on to the caller rather than an incomplete folder.
-            try
-            {
-                DeployFromZipToPath(path);
-            }
-            catch (Exception)
-            {
-                throw;
-            }
+            DeployFromZipToPath(path);
 
             return path;
         }
@@ -83,8 +75,7 @@ namespace OcrBinaryDeployment
 							string platformfix = "";
 							// IntPtr.Size is 4 in a 32-bit process, so a 64-bit process skips
 							// entries under /x86/ and a 32-bit process skips those under /x64/.
-							int bits = System.IntPtr.Size;
-							if ( bits != 4)
+							if (IntPtr.Size != 4)
 							{
 								platformfix = "/x86/";
 							} else {
@@ -136,16 +127,16 @@ namespace OcrBinaryDeployment
         /// Unpacks matching resources of the given assembly into mybasepath\tessdata, skipping
         /// files of equal size.
         /// </summary>
-        public static void DeployLang(string mybasepath, string zipname, Assembly Ass)
+        public static void DeployLang(string mybasepath, string zipname, Assembly assembly)
         {
             string path = Path.Combine(mybasepath, "tessdata");
 
 
-            foreach (string resource in Ass.GetManifestResourceNames().ToArray())
+            foreach (string resource in assembly.GetManifestResourceNames())
             {
                 if (resource.EndsWith(zipname))
                 {
-                    using (ZipFile zip = ZipFile.Read(Ass.GetManifestResourceStream(resource)))
+                    using (ZipFile zip = ZipFile.Read(assembly.GetManifestResourceStream(resource)))
                     {
                         foreach (ZipEntry e in zip)
                         {     
@@ -176,7 +167,7 @@ namespace OcrBinaryDeployment
 
         private static string[] GetAllResources()
         {
-            return Assembly.GetExecutingAssembly().GetManifestResourceNames().ToArray();
+            return Assembly.GetExecutingAssembly().GetManifestResourceNames();
         }
 
         /// <summary>
