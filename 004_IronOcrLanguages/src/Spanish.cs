@@ -17,7 +17,7 @@ namespace IronOcr.Languages
         {
             // The resource name comes from LanguageCode, giving "spa.zip", looked up in the
             // assembly that defines this object's runtime type.
-            OcrBinaryDeployment.AdaptiveDeployment.DeployLang(path, this.LanguageCode + ".zip", Assembly.GetAssembly(base.GetType()));
+            OcrBinaryDeployment.AdaptiveDeployment.DeployLang(path, LanguageCode + ".zip", Assembly.GetAssembly(GetType()));
         }
 
         public override string ToString()
