@@ -350,7 +350,7 @@ namespace IronOcr
         {
             using (Bitmap image = (Bitmap)Bitmap.FromFile(ImageFilePath))
             {
-                return Read((Bitmap)image, CropArea);
+                return Read(image, CropArea);
             }
         }
         /// <summary>
@@ -400,7 +400,7 @@ namespace IronOcr
         /// <returns><see cref="OcrResult"/></returns>
         public OcrResult ReadMultiThreaded(IEnumerable<System.Drawing.Bitmap> Bitmaps, int MaximumNumberOfThreads = 4)
         {
-            var BitmapCollection = Bitmaps.Where(x => x != null).Select(x => x);
+            var BitmapCollection = Bitmaps.Where(x => x != null);
             return Read(BitmapCollection, null, MaximumNumberOfThreads);
         }
 
@@ -431,7 +431,7 @@ namespace IronOcr
         /// <returns><see cref="OcrResult"/></returns>
         public OcrResult ReadMultiThreaded(IEnumerable<System.Drawing.Bitmap> Bitmaps, Rectangle CropArea, int MaximumNumberOfThreads = 4)
         {
-            var BitmapCollection = Bitmaps.Where(x => x != null).Select(x => x);
+            var BitmapCollection = Bitmaps.Where(x => x != null);
             return Read(BitmapCollection, CropArea, MaximumNumberOfThreads);
         }
 
