@@ -157,8 +157,7 @@ namespace IronOcr
         public OcrResult Read(IEnumerable<Image> Images)
         {
             // The cast throws InvalidCastException for any Image that is not a Bitmap.
-            var BitmapCollection = Images.Select(x => (Bitmap)x);
-            return Read(BitmapCollection); //auto-multi thread
+            return Read(Images.Select(x => (Bitmap)x)); //auto-multi thread
         }
 
         /// <summary>
@@ -187,9 +186,8 @@ namespace IronOcr
         /// <returns><see cref="OcrResult"/></returns>
         public OcrResult ReadPdf(string PdfFilePath, IEnumerable<int> PageRange = null)
         {
-            var ImageCollection = FindImagesInPDF(PdfFilePath, PageRange);
             // PDF pages are read with the default of four threads.
-            return ReadMultiThreaded(ImageCollection);
+            return ReadMultiThreaded(FindImagesInPDF(PdfFilePath, PageRange));
         }
 
 
@@ -200,8 +198,7 @@ namespace IronOcr
         /// <returns><see cref="OcrResult"/></returns>
         public OcrResult ReadPdf(byte[] PdfBinaryData, IEnumerable<int> PageRange = null)
         {
-            var ImageCollection = FindImagesInPDF(PdfBinaryData, PageRange);
-            return ReadMultiThreaded(ImageCollection);
+            return ReadMultiThreaded(FindImagesInPDF(PdfBinaryData, PageRange));
         }
 
         /// <summary>
@@ -211,8 +208,7 @@ namespace IronOcr
         /// <returns><see cref="OcrResult"/></returns>
         public OcrResult ReadPdf(string PdfFilePath, int PageNumber)
         {
-            var ImageCollection = FindImagesInPDF(PdfFilePath, new[] { PageNumber });
-            return ReadMultiThreaded(ImageCollection);
+            return ReadMultiThreaded(FindImagesInPDF(PdfFilePath, new[] { PageNumber }));
         }
 
         /// <summary>
@@ -258,8 +254,7 @@ namespace IronOcr
             {
                 throw new FileLoadException("无法从 PdfStreamData 读取字节；请检查流状态。", Ex);
             }
-            var ImageCollection = FindImagesInPDF(buffer, PageRange);
-            return ReadMultiThreaded(ImageCollection);
+            return ReadMultiThreaded(FindImagesInPDF(buffer, PageRange));
         }
 
 
@@ -274,8 +269,7 @@ namespace IronOcr
                 // the temp folder instead.
                 try
                 {
-                    var directory = Path.GetDirectoryName(temp_path);
-                    Directory.CreateDirectory(directory);
+                    Directory.CreateDirectory(Path.GetDirectoryName(temp_path));
                 }
                 catch
                 {
@@ -380,8 +374,7 @@ namespace IronOcr
         {
             // Files are opened lazily when Read enumerates them. A bad path throws rather than
             // being skipped as in Read(IEnumerable<string>).
-            var BitmapCollection = ImageFilePaths.Where(x => x != null).Select(p => (Bitmap)Bitmap.FromFile(p));
-            return Read(BitmapCollection, null, MaximumNumberOfThreads);
+            return Read(ImageFilePaths.Where(x => x != null).Select(p => (Bitmap)Bitmap.FromFile(p)), null, MaximumNumberOfThreads);
         }
 
         /// <summary>
@@ -390,8 +383,7 @@ namespace IronOcr
         /// <returns><see cref="OcrResult"/></returns>
         public OcrResult ReadMultiThreaded(IEnumerable<System.Drawing.Image> Images, int MaximumNumberOfThreads = 4)
         {
-            var BitmapCollection = Images.Where(x => x != null).Select(x => (Bitmap)x);
-            return Read(BitmapCollection, null, MaximumNumberOfThreads);
+            return Read(Images.Where(x => x != null).Select(x => (Bitmap)x), null, MaximumNumberOfThreads);
         }
 
         /// <summary>
@@ -400,8 +392,7 @@ namespace IronOcr
         /// <returns><see cref="OcrResult"/></returns>
         public OcrResult ReadMultiThreaded(IEnumerable<System.Drawing.Bitmap> Bitmaps, int MaximumNumberOfThreads = 4)
         {
-            var BitmapCollection = Bitmaps.Where(x => x != null);
-            return Read(BitmapCollection, null, MaximumNumberOfThreads);
+            return Read(Bitmaps.Where(x => x != null), null, MaximumNumberOfThreads);
         }
 
         //Multi thread + crop
@@ -412,8 +403,7 @@ namespace IronOcr
         /// <returns><see cref="OcrResult"/></returns>
         public OcrResult ReadMultiThreaded(IEnumerable<string> ImageFilePaths, Rectangle CropArea, int MaximumNumberOfThreads = 4)
         {
-            var BitmapCollection = ImageFilePaths.Where(x => x != null).Select(p => (Bitmap)Bitmap.FromFile(p));
-            return Read(BitmapCollection, CropArea, MaximumNumberOfThreads);
+            return Read(ImageFilePaths.Where(x => x != null).Select(p => (Bitmap)Bitmap.FromFile(p)), CropArea, MaximumNumberOfThreads);
         }
         /// <summary>
         /// 执行一个 OcrResult 表示在指定对 <see cref="System.Drawing.Image" /> 对象收集的图像收集的 CydaDor 阅读器，并在系列中指派剩余的裁剪区域。Edit优化的 CydaDor的算法代码和全面性能。
@@ -421,8 +411,7 @@ namespace IronOcr
         /// <returns><see cref="OcrResult"/></returns>
         public OcrResult ReadMultiThreaded(IEnumerable<System.Drawing.Image> Images, Rectangle CropArea, int MaximumNumberOfThreads = 4)
         {
-            var BitmapCollection = Images.Where(x => x != null).Select(x => (Bitmap)x);
-            return Read(BitmapCollection, CropArea, MaximumNumberOfThreads);
+            return Read(Images.Where(x => x != null).Select(x => (Bitmap)x), CropArea, MaximumNumberOfThreads);
         }
 
         /// <summary>
@@ -431,8 +420,7 @@ namespace IronOcr
         /// <returns><see cref="OcrResult"/></returns>
         public OcrResult ReadMultiThreaded(IEnumerable<System.Drawing.Bitmap> Bitmaps, Rectangle CropArea, int MaximumNumberOfThreads = 4)
         {
-            var BitmapCollection = Bitmaps.Where(x => x != null);
-            return Read(BitmapCollection, CropArea, MaximumNumberOfThreads);
+            return Read(Bitmaps.Where(x => x != null), CropArea, MaximumNumberOfThreads);
         }
 
         //Internal Read/Crop functions
