@@ -127,8 +127,7 @@ namespace IronOcr
                 }
                 try
                 {
-                    Bitmap image = (Bitmap)Bitmap.FromFile(path);
-                    ImagesCollection.Add(image);
+                    ImagesCollection.Add((Bitmap)Bitmap.FromFile(path));
                 }
                 catch
                 {
