@@ -13,14 +13,14 @@ Public Class Utilidades
             Dim ben = ListaBeneficiarios.Where(Function(x) Not Bancos.Genericas.IBANCorrecto(x.IBAN)).ToList
 
 
-            Dim m1ensajeAviso As String = ""
+            Dim mensajeAviso As String = ""
             If ben.Count > 0 Then
                 For Each b As Beneficiario In ben
-                    m1ensajeAviso &= "El beneficiacio " & b.NOMBRE & " Pago: " & b.IdentificacionPago & " tiene un IBAN Incorrecto." & vbCrLf
+                    mensajeAviso &= "El beneficiacio " & b.NOMBRE & " Pago: " & b.IdentificacionPago & " tiene un IBAN Incorrecto." & vbCrLf
                 Next
             End If
 
-            If m1ensajeAviso <> "" Then Throw New Exception(m1ensajeAviso)
+            If mensajeAviso <> "" Then Throw New Exception(mensajeAviso)
 
 
             ' CIF followed by SUFIJO. This one array is shared by the initiating party and the
