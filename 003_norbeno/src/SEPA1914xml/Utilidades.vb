@@ -37,14 +37,14 @@ Namespace SEPA1914xml
                 miD.CstmrDrctDbtInitn.GrpHdr.InitgPty.Nm = Datos.Presentador.Nombre
                 miD.CstmrDrctDbtInitn.GrpHdr.InitgPty.Id = New SEPA_1914XML.Party6Choice
 
-                Dim temp(0) As SEPA_1914XML.GenericOrganisationIdentification1
+                Dim identificacionesPresentador(0) As SEPA_1914XML.GenericOrganisationIdentification1
                 Dim OrganisationIdentificationSchemeName1Choice As New OrganisationIdentificationSchemeName1Choice
                 ' The presenter uses Cd "CORE" here, while the creditor scheme id below uses Prtry
                 ' "SEPA". ItemElementName has to agree with each of them.
                 OrganisationIdentificationSchemeName1Choice.Item = "CORE"
                 OrganisationIdentificationSchemeName1Choice.ItemElementName = ItemChoiceType.Cd
-                temp(0) = New SEPA_1914XML.GenericOrganisationIdentification1 With {.Id = Bancos.Genericas.CalcularIdentificadorSEPA(Datos.Presentador.NIF, "ES", Datos.Presentador.Sufijo), .SchmeNm = OrganisationIdentificationSchemeName1Choice}
-                miD.CstmrDrctDbtInitn.GrpHdr.InitgPty.Id.Item = New SEPA_1914XML.OrganisationIdentification4 With {.Othr = temp}
+                identificacionesPresentador(0) = New SEPA_1914XML.GenericOrganisationIdentification1 With {.Id = Bancos.Genericas.CalcularIdentificadorSEPA(Datos.Presentador.NIF, "ES", Datos.Presentador.Sufijo), .SchmeNm = OrganisationIdentificationSchemeName1Choice}
+                miD.CstmrDrctDbtInitn.GrpHdr.InitgPty.Id.Item = New SEPA_1914XML.OrganisationIdentification4 With {.Othr = identificacionesPresentador}
 
 
                 Dim tablaOrdenantes As New List(Of SEPA_1914XML.PaymentInstructionInformation4)
@@ -102,12 +102,12 @@ Namespace SEPA1914xml
                     oPaymentInstructionInformation.CdtrSchmeId = New SEPA_1914XML.PartyIdentification32
                     oPaymentInstructionInformation.CdtrSchmeId.Id = New SEPA_1914XML.Party6Choice
 
-                    Dim temp2(0) As SEPA_1914XML.GenericOrganisationIdentification1
+                    Dim identificacionesAcreedor(0) As SEPA_1914XML.GenericOrganisationIdentification1
                     Dim OrganisationIdentificationSchemeName1Choice2 As New OrganisationIdentificationSchemeName1Choice
                     OrganisationIdentificationSchemeName1Choice2.Item = "SEPA"
                     OrganisationIdentificationSchemeName1Choice2.ItemElementName = ItemChoiceType.Prtry
-                    temp2(0) = New SEPA_1914XML.GenericOrganisationIdentification1 With {.Id = Bancos.Genericas.CalcularIdentificadorSEPA(AcreedorActivo.NIF, "ES", AcreedorActivo.Sufijo), .SchmeNm = OrganisationIdentificationSchemeName1Choice2}
-                    oPaymentInstructionInformation.CdtrSchmeId.Id.Item = New SEPA_1914XML.OrganisationIdentification4 With {.Othr = temp2}
+                    identificacionesAcreedor(0) = New SEPA_1914XML.GenericOrganisationIdentification1 With {.Id = Bancos.Genericas.CalcularIdentificadorSEPA(AcreedorActivo.NIF, "ES", AcreedorActivo.Sufijo), .SchmeNm = OrganisationIdentificationSchemeName1Choice2}
+                    oPaymentInstructionInformation.CdtrSchmeId.Id.Item = New SEPA_1914XML.OrganisationIdentification4 With {.Othr = identificacionesAcreedor}
 
                     Dim tablaRecibos As New List(Of SEPA_1914XML.DirectDebitTransactionInformation9)
                     Dim oDirectDebitTransactionInformation As SEPA_1914XML.DirectDebitTransactionInformation9
@@ -157,18 +157,18 @@ Namespace SEPA1914xml
                             oDirectDebitTransactionInformation.Dbtr.PstlAdr.AdrLine = linea
                         End If
                         oDirectDebitTransactionInformation.Dbtr.Id = New SEPA_1914XML.Party6Choice
-                        Dim temp10(0) As SEPA_1914XML.GenericPersonIdentification1
-                        Dim temp11 As New PersonIdentificationSchemeName1Choice
-                        temp11.Item = "CORE"
-                        temp11.ItemElementName = ItemChoiceType1.Cd
-                        temp10(0) = New SEPA_1914XML.GenericPersonIdentification1
+                        Dim identificacionesDeudor(0) As SEPA_1914XML.GenericPersonIdentification1
+                        Dim esquemaDeudor As New PersonIdentificationSchemeName1Choice
+                        esquemaDeudor.Item = "CORE"
+                        esquemaDeudor.ItemElementName = ItemChoiceType1.Cd
+                        identificacionesDeudor(0) = New SEPA_1914XML.GenericPersonIdentification1
                         ' With no debtor identification the debtor's Id is left out, as it would
                         ' carry the scheme name without the mandatory id.
                         If ReciboActivo.IdentificacionDeudor <> "" Then
-                            temp10(0).Id = Bancos.Genericas.CalcularIdentificadorSEPA(ReciboActivo.IdentificacionDeudor, "ES", AcreedorActivo.Sufijo)
+                            identificacionesDeudor(0).Id = Bancos.Genericas.CalcularIdentificadorSEPA(ReciboActivo.IdentificacionDeudor, "ES", AcreedorActivo.Sufijo)
                         End If
-                        temp10(0).SchmeNm = temp11
-                        oDirectDebitTransactionInformation.Dbtr.Id.Item = New SEPA_1914XML.PersonIdentification5 With {.Othr = temp10}
+                        identificacionesDeudor(0).SchmeNm = esquemaDeudor
+                        oDirectDebitTransactionInformation.Dbtr.Id.Item = New SEPA_1914XML.PersonIdentification5 With {.Othr = identificacionesDeudor}
                         If ReciboActivo.IdentificacionDeudor = "" Then oDirectDebitTransactionInformation.Dbtr.Id = Nothing
 
                         oDirectDebitTransactionInformation.DbtrAcct = New SEPA_1914XML.CashAccount16
