@@ -395,7 +395,6 @@ Public Module StringExtensions
         Try
             Dim indice As Integer
             Dim c As Object
-            Dim ubicacion As Integer
             Dim ret As String
 
             Dim longitud As Integer = StringOrigen.Length - 1
@@ -428,7 +427,6 @@ Public Module StringExtensions
     Public Function ConvierteStrings(StringOrigen As String, jcOrigen As Caracteres.JuegoCaracteres, jcDestino As Caracteres.JuegoCaracteres) As String
         Try
             Dim indice As Integer
-            Dim c As Integer
             Dim ubicacion As Integer
 
             Dim juegoOrigen As Char() = Caracteres.juegos(jcOrigen)

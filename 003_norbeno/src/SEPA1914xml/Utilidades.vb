@@ -115,7 +115,6 @@ Namespace SEPA1914xml
                     ' across iterations of the creditor loop. The numbering therefore continues
                     ' from one block to the next.
                     Dim Contador As Integer
-                    Dim SoloMes As String = Now.ToString("yyyyMMddhhmmss")
                     Dim ReciboActivo As Bancos.SEPA.DatosRecibo
                     For Each ReciboActivo In AcreedorActivo.DatosRecibo
                         Contador += 1
