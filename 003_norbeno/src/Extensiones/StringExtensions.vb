@@ -570,7 +570,7 @@ Public Module StringExtensions
                 If MesString > 0 Then
                     Return New Date(_anno, MesString, Integer.Parse(fc(0)))
                 Else
-                    Return New Date(_anno, Integer.Parse(fc(1).ToString), Integer.Parse(fc(0)))
+                    Return New Date(_anno, Integer.Parse(fc(1)), Integer.Parse(fc(0)))
                 End If
 
             End If
