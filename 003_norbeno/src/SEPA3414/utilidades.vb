@@ -25,8 +25,8 @@ Public Class Utilidades
 
             ' CIF followed by SUFIJO. This one array is shared by the initiating party and the
             ' debtor.
-            Dim BanCostToId(0) As GenericOrganisationIdentification1
-            BanCostToId(0) = New GenericOrganisationIdentification1 With {.Id = Ordenante.CIF & Ordenante.SUFIJO}
+            Dim identificacionesOrdenante(0) As GenericOrganisationIdentification1
+            identificacionesOrdenante(0) = New GenericOrganisationIdentification1 With {.Id = Ordenante.CIF & Ordenante.SUFIJO}
 
             Dim d As Document = New Document
             d.CstmrCdtTrfInitn = New CustomerCreditTransferInitiationV03
@@ -45,7 +45,7 @@ Public Class Utilidades
             d.CstmrCdtTrfInitn.GrpHdr.CtrlSumSpecified = True
             d.CstmrCdtTrfInitn.GrpHdr.InitgPty = New PartyIdentification32
             d.CstmrCdtTrfInitn.GrpHdr.InitgPty.Nm = Ordenante.NOMBRE
-            d.CstmrCdtTrfInitn.GrpHdr.InitgPty.Id = New Party6Choice With {.Item = New OrganisationIdentification4 With {.Othr = BanCostToId}}
+            d.CstmrCdtTrfInitn.GrpHdr.InitgPty.Id = New Party6Choice With {.Item = New OrganisationIdentification4 With {.Othr = identificacionesOrdenante}}
             d.CstmrCdtTrfInitn.GrpHdr.InitgPty.PstlAdr = New PostalAddress6
             d.CstmrCdtTrfInitn.GrpHdr.InitgPty.PstlAdr.StrtNm = Ordenante.DOMICILIO
             If Ordenante.NUMERO <> "" Then
@@ -82,7 +82,7 @@ Public Class Utilidades
             pi3.ReqdExctnDt = FechaEjecucion
             pi3.Dbtr = New PartyIdentification32
             pi3.Dbtr.Id = New Party6Choice
-            pi3.Dbtr.Id.Item = New OrganisationIdentification4 With {.Othr = BanCostToId}
+            pi3.Dbtr.Id.Item = New OrganisationIdentification4 With {.Othr = identificacionesOrdenante}
             pi3.Dbtr.Nm = Ordenante.NOMBRE
             pi3.Dbtr.PstlAdr = New PostalAddress6
             pi3.Dbtr.PstlAdr.StrtNm = Ordenante.DOMICILIO
