@@ -1,6 +1,6 @@
-// Stand-in for the DevExpress WPF suite (printing), compile-only like the rest of this folder:
-// the types that 001_zendaVex's added classes use (ucVisualizadorInformes.xaml,
-// tsXtraReportPreviewModel), written from those callers. Nothing here runs.
+// Stand-in for the DevExpress WPF suite (printing: the report preview model and the export
+// settings), compile-only like the rest of this folder: the types that ucVisualizadorInformes.xaml
+// and tsXtraReportPreviewModel in 001_zendaVex use. Nothing here runs.
 using System;
 using System.Windows;
 using System.Windows.Markup;
