@@ -205,8 +205,8 @@ Partial Public Class ApCabLin
             End If
         End If
         ' The refresh of other tabs on save is hooked only when ModoEventosContextoSavingChanges
-        ' is 0.
-        If Configuracion.ModoEventosContextoSavingChanges = 0 AndAlso Me.bdEntidad IsNot Nothing Then AddHandler Me.bdEntidad.SavingChanges, AddressOf Contexto_SavingChanges
+        ' is EventoSavingChanges.
+        If Configuracion.ModoEventosContextoSavingChanges = ModoContextoSavingChangesEnum.EventoSavingChanges AndAlso Me.bdEntidad IsNot Nothing Then AddHandler Me.bdEntidad.SavingChanges, AddressOf Contexto_SavingChanges
 
         ' Restoring the grid layout waits for Loaded, when the grids exist in the visual tree.
         AddHandler uc.Loaded, AddressOf usctrl_Cargado

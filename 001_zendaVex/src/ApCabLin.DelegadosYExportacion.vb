@@ -155,7 +155,7 @@ Partial Public Class ApCabLin
                     ' DC was captured before this, so the index is read from the old record while
                     ' the data is reloaded into a fresh context.
                     ContenedorCL.Aplicacion.bdEntidad = IApCL.ObtieneContexto(dcn)
-                    If Configuracion.ModoEventosContextoSavingChanges = 0 AndAlso ContenedorCL.Aplicacion.bdEntidad IsNot Nothing Then AddHandler ContenedorCL.Aplicacion.bdEntidad.SavingChanges, AddressOf ContenedorCL.Aplicacion.Contexto_SavingChanges
+                    If Configuracion.ModoEventosContextoSavingChanges = ModoContextoSavingChangesEnum.EventoSavingChanges AndAlso ContenedorCL.Aplicacion.bdEntidad IsNot Nothing Then AddHandler ContenedorCL.Aplicacion.bdEntidad.SavingChanges, AddressOf ContenedorCL.Aplicacion.Contexto_SavingChanges
 
                     If campoIndice Is Nothing Then
                         EstableceDataContext(Nothing, BackGround)

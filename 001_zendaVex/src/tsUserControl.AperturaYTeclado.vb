@@ -390,8 +390,8 @@ Partial Public MustInherit Class tsUserControl
             Else
                 RellenaContextoOCDesdeDBcontext()
             End If
-            ' SavingChanges is hooked only in mode 0 and only for an ObjectContext.
-            If Configuracion.ModoEventosContextoSavingChanges = 0 AndAlso Contexto.GetType.BaseType Is GetType(ObjectContext) Then AddHandler CType(Contexto, ObjectContext).SavingChanges, AddressOf Contexto_SavingChanges
+            ' SavingChanges is hooked only in EventoSavingChanges mode and only for an ObjectContext.
+            If Configuracion.ModoEventosContextoSavingChanges = ModoContextoSavingChangesEnum.EventoSavingChanges AndAlso Contexto.GetType.BaseType Is GetType(ObjectContext) Then AddHandler CType(Contexto, ObjectContext).SavingChanges, AddressOf Contexto_SavingChanges
             PermisosConcedidos = ObtienePermisos()
             ' Without Consultar, configuration throws. The outer catch closes the splash and
             ' rethrows, so no tab or window is built.
