@@ -124,7 +124,6 @@ Partial Public Class ApCabLin
                     ApCL.ErroresValidacion = New ErroresValidacion(Cntr.lpMensajes)
                     ApCL.EstableceDataContext(ValorCampoIndice)
 
-                    Dim ucAux As UserControl = Aplicacion
                     ApCL.EstableceOrigenDatosAuxiliares()
 
                     pan.Content = Cntr
@@ -362,13 +361,9 @@ Partial Public Class ApCabLin
     Public Function f1(Of T)() As T
 
 
-        Dim resultado As T
         ' Without a parameterless constructor, GetConstructor returns Nothing and Invoke throws
         ' NullReferenceException.
-        resultado = CType(GetType(T).GetConstructor(New Type() {}).Invoke(New Object() {}), T)
-
-
-        Return resultado
+        Return CType(GetType(T).GetConstructor(New Type() {}).Invoke(New Object() {}), T)
     End Function
     ''' <summary>
     ''' Instancia un tipo que se pasa como parámetro, devolviendo una instancia de ella.Solo funciona con clases que tengan Sub New sin parámetros pues llama a dicho contructor

@@ -258,8 +258,7 @@ Partial Public Class ApCabLin
 
     Public Shared Function CreateLinkPreviewModel(ByVal printableControl As IPrintableControl) As LinkPreviewModel
         Dim link As New PrintableControlLink(printableControl)
-        Dim linkPreviewModel As New LinkPreviewModel(link)
-        Return linkPreviewModel
+        Return New LinkPreviewModel(link)
     End Function
 
     Private Sub _tsgc_Opened(sender As Object, e As RoutedEventArgs)
@@ -270,11 +269,8 @@ Partial Public Class ApCabLin
                 For Each m As Object In CType(sender, ContextMenu).Items
                     Select Case ObjetoNothingAVacio(m.tag)
                         Case "MI_ELIMINA"
-                            Dim tsgc1 As tsGridControl = CType(CType(sender, ContextMenu).PlacementTarget, tsGridControl)
                             m.isenabled = False
                         Case "MI_EXPORTAR", "MI_EXPORTAR_EXCEL"
-                            Dim tsgc1 As tsGridControl = CType(CType(sender, ContextMenu).PlacementTarget, tsGridControl)
-
                             m.isenabled = PermisosConcedidos.Exportar
                     End Select
                 Next
@@ -297,8 +293,6 @@ Partial Public Class ApCabLin
 
 
                             Case "MI_EXPORTAR", "MI_EXPORTAR_EXCEL"
-                                Dim tsgc1 As tsGridControl = CType(CType(sender, ContextMenu).PlacementTarget, tsGridControl)
-
                                 m.isenabled = PermisosConcedidos.Exportar
                         End Select
                     End If

@@ -185,9 +185,9 @@ Partial Public Class ApCabLin
                             Dim ObjetoSeleccionado As Object = ObjetosSeleccionables(0).Objeto
                             ' ContextIdle runs the security text load after layout and binding
                             ' work for the new record has finished.
-                            DirectCast(uc, UserControl).Dispatcher.BeginInvoke(Sub()
-                                                                                   Comun.CargarTextoSeguridadTextControls(ObjetoSeleccionado)
-                                                                               End Sub, DispatcherPriority.ContextIdle)
+                            uc.Dispatcher.BeginInvoke(Sub()
+                                                          Comun.CargarTextoSeguridadTextControls(ObjetoSeleccionado)
+                                                      End Sub, DispatcherPriority.ContextIdle)
                         End If
                         ' With an index field, each new record gets its own "<type>.<title>.NUEVO"
                         ' tag. Without one, the tag is just the type name.
@@ -243,9 +243,9 @@ Partial Public Class ApCabLin
                         Me.DocPanel.Tag = uc.GetType.Name
 
                         If Not FuerzaCambio Then
-                            DirectCast(uc, UserControl).Dispatcher.BeginInvoke(Sub()
-                                                                                   Comun.CargarTextoSeguridadTextControls(ObjetoSeleccionado)
-                                                                               End Sub, DispatcherPriority.ContextIdle)
+                            uc.Dispatcher.BeginInvoke(Sub()
+                                                          Comun.CargarTextoSeguridadTextControls(ObjetoSeleccionado)
+                                                      End Sub, DispatcherPriority.ContextIdle)
                         End If
 
                 End Select

@@ -192,11 +192,11 @@ Partial Public Class ApCabLin
                 Try
                     If ObjetoActual.GetType Is GetType(tsGridControl) Then
                         Dim tsgr As tsGridControl = DirectCast(ObjetoActual, tsGridControl)
-                        Dim Columna As tsGridColumn = TryCast(DirectCast(ObjetoActual, tsGridControl).CurrentColumn, tsGridColumn)
+                        Dim Columna As tsGridColumn = TryCast(tsgr.CurrentColumn, tsGridColumn)
                         ' Enter moves to the next cell unless the current column captures Enter
                         ' itself.
                         If Not (Columna IsNot Nothing AndAlso Columna.CapturarEnter) Then
-                            DirectCast(ObjetoActual, tsGridControl).View.MoveNextCell()
+                            tsgr.View.MoveNextCell()
                             e.Handled = True
                         End If
                     End If

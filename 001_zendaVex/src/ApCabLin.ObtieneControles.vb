@@ -314,7 +314,6 @@ Partial Public Class ApCabLin
                     ElseIf child.GetType Is GetType(Controls.RadioButton) AndAlso child.content.GetType IsNot GetType(String) Then
                         ObtieneControlesTS(child.content, ListaControles, ObjetosContenedores, Lineas, NumeroObjetos)
                     ElseIf child.GetType Is GetType(Core.DXTabControl) Then
-                        Dim DXTC As Core.DXTabControl = child
                         ' The tab control is recorded as a container before its items are walked,
                         ' so it comes ahead of anything inside it.
                         Me.ObjetosContenedores.Add(child)

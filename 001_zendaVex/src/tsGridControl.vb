@@ -239,8 +239,7 @@ End Sub
 Private Shared Function RemoveDiacriticsCustom(ByVal text As String) As String
 	Dim normalized = text.Normalize(System.Text.NormalizationForm.FormD)
 	Dim sb = normalized.Where(Function(ch) System.Globalization.CharUnicodeInfo.GetUnicodeCategory(ch) <> System.Globalization.UnicodeCategory.NonSpacingMark)
-	Dim result = String.Concat(sb)
-	Return result.Normalize(System.Text.NormalizationForm.FormC)
+	Return String.Concat(sb).Normalize(System.Text.NormalizationForm.FormC)
 End Function
 
 Public Sub DeshabilitaSeleccionMultiple()

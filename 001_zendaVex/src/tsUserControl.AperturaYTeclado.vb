@@ -278,8 +278,7 @@ Partial Public MustInherit Class tsUserControl
             If Estado <> EstadosAplicacion.Cancelado Then
                 'Grabamos una referencia al grupo de documentos y el manejador.
                 If DocumentGroup Is Nothing Then
-                    Dim Traza As String = Environment.StackTrace
-                    Throw New Exception("DocumentGroup es nothing. Pila de llamadas: " & Traza)
+                    Throw New Exception("DocumentGroup es nothing. Pila de llamadas: " & Environment.StackTrace)
                 End If
                 GrupoDocumentos = DocumentGroup
                 If ApCabLin.dm Is Nothing Then
@@ -410,7 +409,7 @@ Partial Public MustInherit Class tsUserControl
                     tsGridControl.EstableceFilterPopupModePredeterminados(rejilla)
                 Next
                 ' Ordering by TabIndex makes Enter navigation follow tab order.
-                ObjetosSeleccionables = ObjetosSeleccionables.OrderBy(Function(os) os.TabIndex).Select(Function(os) os).ToList
+                ObjetosSeleccionables = ObjetosSeleccionables.OrderBy(Function(os) os.TabIndex).ToList
 
                 AddHandler Me.Loaded, AddressOf uc_Loaded
 

@@ -241,11 +241,8 @@ Partial Public MustInherit Class tsUserControl
     End Sub
 
     Friend Function DCPrincipal(Optional BackGround As Boolean = False, Optional FuerzaNuevo As Boolean = False, Optional Refrescar As Boolean = False) As EstadosAplicacion
-        Dim Contexto As ObjectContext = Nothing
         Try
-            Dim Estado As EstadosAplicacion
-            Estado = EstableceDCPrincipal(BackGround, FuerzaNuevo, Refrescar)
-            Return Estado
+            Return EstableceDCPrincipal(BackGround, FuerzaNuevo, Refrescar)
         Catch ex As Exception
             If DelegadoErrorNoControlado IsNot Nothing Then
                 DelegadoErrorNoControlado.Invoke(Me, ex)

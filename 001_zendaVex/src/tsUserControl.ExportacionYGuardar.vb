@@ -19,10 +19,7 @@ Partial Public MustInherit Class tsUserControl
     Private Sub _tsgc_Opened(sender As Object, e As RoutedEventArgs)
         Try
             Dim cm As ContextMenu = sender
-            Dim tsgc As tsGridControl
-            Dim _tsgc As tsGridControl = cm.PlacementTarget
-
-            tsgc = CType(_tsgc, tsGridControl)
+            Dim tsgc As tsGridControl = cm.PlacementTarget
 
 
             Dim fila As Object = tsgc.CurrentItem
@@ -67,10 +64,9 @@ Partial Public MustInherit Class tsUserControl
         Try
             Dim mi As MenuItem = CType(sender, MenuItem)
             Dim cm As ContextMenu = mi.Parent
-            Dim tsgc As tsGridControl
-            Dim _tsgc As tsGridControl = cm.PlacementTarget
+            Dim tsgc As tsGridControl = cm.PlacementTarget
             'Volvemos a darles permiso a las columnas para que se puedan exportar
-            For Each c As DevExpress.Xpf.Grid.GridColumn In _tsgc.Columns
+            For Each c As DevExpress.Xpf.Grid.GridColumn In tsgc.Columns
                 ' Exact type comparison, so only columns whose type is exactly tsGridColumn are
                 ' changed.
                 If c.GetType Is GetType(tsGridColumn) Then
@@ -78,11 +74,9 @@ Partial Public MustInherit Class tsUserControl
                 End If
             Next
 
-            tsgc = CType(_tsgc, tsGridControl)
-
             Dim tw As TableView = tsgc.View
             Dim saveFileDialog1 As New Microsoft.Win32.SaveFileDialog()
-            saveFileDialog1.FileName = System.IO.Path.GetDirectoryName("Exportacion") + (_tsgc.NombreTablaBase.NothingAVacio + " Exportacion.xlsx").Trim
+            saveFileDialog1.FileName = System.IO.Path.GetDirectoryName("Exportacion") + (tsgc.NombreTablaBase.NothingAVacio + " Exportacion.xlsx").Trim
             saveFileDialog1.Filter = "Fichero Excel (*.xls, *.xlsx, *.csv)|*.xls;*.xlsx;*.csv"
             saveFileDialog1.DefaultExt = ".xlsx"
             If saveFileDialog1.ShowDialog Then
@@ -114,10 +108,9 @@ Partial Public MustInherit Class tsUserControl
     Private Sub _Exportar(sender As Object, e As Windows.RoutedEventArgs)
         Dim mi As MenuItem = CType(sender, MenuItem)
         Dim cm As ContextMenu = mi.Parent
-        Dim tsgc As tsGridControl
-        Dim _tsgc As tsGridControl = cm.PlacementTarget
+        Dim tsgc As tsGridControl = cm.PlacementTarget
 
-        For Each c As DevExpress.Xpf.Grid.GridColumn In _tsgc.Columns
+        For Each c As DevExpress.Xpf.Grid.GridColumn In tsgc.Columns
             If c.GetType Is GetType(tsGridColumn) Then
                 ' Only columns marked as not printable are hidden from printing. The Excel export
                 ' sets them back to True.
@@ -125,7 +118,6 @@ Partial Public MustInherit Class tsUserControl
             End If
         Next
 
-        tsgc = CType(_tsgc, tsGridControl)
         Dim cancelar As Boolean = tsgc.LanzaAntesExportar(tsgc)
         If cancelar = False Then
             Dim tw As TableView = tsgc.View

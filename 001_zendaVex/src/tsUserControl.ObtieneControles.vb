@@ -339,7 +339,6 @@ Partial Public MustInherit Class tsUserControl
                             a.ContextMenu = cm
                         End If
                     ElseIf o.GetType Is GetType(DXTabControl) Then 'esto para TabControls
-                        Dim t As DXTabControl = CType(o, DXTabControl)
                         Me.ObjetosContenedores.Add(o)
                         ObtieneControlesTS(o, ListaControles, ObjetosContenedores, Lineas, NumeroObjetos)
                     ElseIf o.GetType Is GetType(DXTabItem) Then  'Pasa por los contenedores
