@@ -371,19 +371,19 @@ Partial Public Class ApCabLin
     Public Sub Eliminar(sender As Object, e As ItemClickEventArgs)
         Try
             If DXMessageBox.Show("¿Está seguro de querer eliminar el registro?", "Atención", MessageBoxButton.YesNo) = MessageBoxResult.Yes Then
-                Dim AEliminar = False
+                Dim Cancelar = False
                 Dim problemas As Hashtable = Nothing
-                RaiseEvent AntesEliminar(sender, e, AEliminar, problemas)
+                RaiseEvent AntesEliminar(sender, e, Cancelar, problemas)
                 ' A critical validation error on the form blocks the delete the same way a handler
                 ' veto does.
                 If ErroresValidacion.Count > 0 Then
                     If ErroresValidacion.Errores.Where(Function(ev) ev.Tipo = ErrorType.Critical).Count > 0 Then
-                        AEliminar = True
+                        Cancelar = True
                     End If
                 End If
-                ' AEliminar set to True means the delete is cancelled, either by the AntesEliminar
+                ' Cancelar set to True means the delete is cancelled, either by the AntesEliminar
                 ' handler or by a critical validation error found just above.
-                If Not AEliminar Then
+                If Not Cancelar Then
                     bdEntidad.DeleteObject(DataContext)
                     ' Contexts that implement ItsObjectContext save through GuardarCambios instead
                     ' of SaveChanges.

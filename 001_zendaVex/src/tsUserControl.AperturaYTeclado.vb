@@ -94,18 +94,18 @@ Partial Public MustInherit Class tsUserControl
                             psCapturarEnter = psPropiedades.CapturarEnter
                         End If
 
-                        Dim EsComboAbierto As Boolean
+                        Dim DesplegableCerrado As Boolean
                         Select Case ObjetoActual.GetType
                             Case GetType(ComboBoxEdit)
-                                ' EsComboAbierto is True when the popup is closed. While a popup
-                                ' is open, Enter is left to the editor to pick an item.
-                                EsComboAbierto = Not TryCast(ObjetoActual, ComboBoxEdit).IsPopupOpen
+                                ' While a popup is open, Enter is left to the editor to pick an
+                                ' item.
+                                DesplegableCerrado = Not TryCast(ObjetoActual, ComboBoxEdit).IsPopupOpen
                             Case GetType(DevExpress.Xpf.Grid.LookUp.LookUpEdit)
-                                EsComboAbierto = Not TryCast(ObjetoActual, DevExpress.Xpf.Grid.LookUp.LookUpEdit).IsPopupOpen
+                                DesplegableCerrado = Not TryCast(ObjetoActual, DevExpress.Xpf.Grid.LookUp.LookUpEdit).IsPopupOpen
                             Case Else
-                                EsComboAbierto = True
+                                DesplegableCerrado = True
                         End Select
-                        If EsComboAbierto And psCapturarEnter Then
+                        If DesplegableCerrado And psCapturarEnter Then
                             'Obtenemos el control seleccionable siguiente al control de nuestro objeto actual
                             Dim Obj As ObjetoSeleccionable, pObjetoActual As Object
                             ' The current number must exist in ObjetosSeleccionables, or First
