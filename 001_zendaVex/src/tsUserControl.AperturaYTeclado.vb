@@ -94,18 +94,18 @@ Partial Public MustInherit Class tsUserControl
                             psCapturarEnter = psPropiedades.CapturarEnter
                         End If
 
-                        Dim EsComboAbierto As Boolean
+                        Dim DesplegableCerrado As Boolean
                         Select Case ObjetoActual.GetType
                             Case GetType(ComboBoxEdit)
-                                ' EsComboAbierto is True when the popup is closed. While a popup
-                                ' is open, Enter is left to the editor to pick an item.
-                                EsComboAbierto = Not TryCast(ObjetoActual, ComboBoxEdit).IsPopupOpen
+                                ' While a popup is open, Enter is left to the editor to pick an
+                                ' item.
+                                DesplegableCerrado = Not TryCast(ObjetoActual, ComboBoxEdit).IsPopupOpen
                             Case GetType(DevExpress.Xpf.Grid.LookUp.LookUpEdit)
-                                EsComboAbierto = Not TryCast(ObjetoActual, DevExpress.Xpf.Grid.LookUp.LookUpEdit).IsPopupOpen
+                                DesplegableCerrado = Not TryCast(ObjetoActual, DevExpress.Xpf.Grid.LookUp.LookUpEdit).IsPopupOpen
                             Case Else
-                                EsComboAbierto = True
+                                DesplegableCerrado = True
                         End Select
-                        If EsComboAbierto And psCapturarEnter Then
+                        If DesplegableCerrado And psCapturarEnter Then
                             'Obtenemos el control seleccionable siguiente al control de nuestro objeto actual
                             Dim Obj As ObjetoSeleccionable, pObjetoActual As Object
                             ' The current number must exist in ObjetosSeleccionables, or First
@@ -278,8 +278,7 @@ Partial Public MustInherit Class tsUserControl
             If Estado <> EstadosAplicacion.Cancelado Then
                 'Grabamos una referencia al grupo de documentos y el manejador.
                 If DocumentGroup Is Nothing Then
-                    Dim Traza As String = Environment.StackTrace
-                    Throw New Exception("DocumentGroup es nothing. Pila de llamadas: " & Traza)
+                    Throw New Exception("DocumentGroup es nothing. Pila de llamadas: " & Environment.StackTrace)
                 End If
                 GrupoDocumentos = DocumentGroup
                 If ApCabLin.dm Is Nothing Then
@@ -390,8 +389,8 @@ Partial Public MustInherit Class tsUserControl
             Else
                 RellenaContextoOCDesdeDBcontext()
             End If
-            ' SavingChanges is hooked only in mode 0 and only for an ObjectContext.
-            If Configuracion.ModoEventosContextoSavingChanges = 0 AndAlso Contexto.GetType.BaseType Is GetType(ObjectContext) Then AddHandler CType(Contexto, ObjectContext).SavingChanges, AddressOf Contexto_SavingChanges
+            ' SavingChanges is hooked only in EventoSavingChanges mode and only for an ObjectContext.
+            If Configuracion.ModoEventosContextoSavingChanges = ModoContextoSavingChangesEnum.EventoSavingChanges AndAlso Contexto.GetType.BaseType Is GetType(ObjectContext) Then AddHandler CType(Contexto, ObjectContext).SavingChanges, AddressOf Contexto_SavingChanges
             PermisosConcedidos = ObtienePermisos()
             ' Without Consultar, configuration throws. The outer catch closes the splash and
             ' rethrows, so no tab or window is built.
@@ -410,7 +409,7 @@ Partial Public MustInherit Class tsUserControl
                     tsGridControl.EstableceFilterPopupModePredeterminados(rejilla)
                 Next
                 ' Ordering by TabIndex makes Enter navigation follow tab order.
-                ObjetosSeleccionables = ObjetosSeleccionables.OrderBy(Function(os) os.TabIndex).Select(Function(os) os).ToList
+                ObjetosSeleccionables = ObjetosSeleccionables.OrderBy(Function(os) os.TabIndex).ToList
 
                 AddHandler Me.Loaded, AddressOf uc_Loaded
 

@@ -124,7 +124,6 @@ Partial Public Class ApCabLin
                     ApCL.ErroresValidacion = New ErroresValidacion(Cntr.lpMensajes)
                     ApCL.EstableceDataContext(ValorCampoIndice)
 
-                    Dim ucAux As UserControl = Aplicacion
                     ApCL.EstableceOrigenDatosAuxiliares()
 
                     pan.Content = Cntr
@@ -205,8 +204,8 @@ Partial Public Class ApCabLin
             End If
         End If
         ' The refresh of other tabs on save is hooked only when ModoEventosContextoSavingChanges
-        ' is 0.
-        If Configuracion.ModoEventosContextoSavingChanges = 0 AndAlso Me.bdEntidad IsNot Nothing Then AddHandler Me.bdEntidad.SavingChanges, AddressOf Contexto_SavingChanges
+        ' is EventoSavingChanges.
+        If Configuracion.ModoEventosContextoSavingChanges = ModoContextoSavingChangesEnum.EventoSavingChanges AndAlso Me.bdEntidad IsNot Nothing Then AddHandler Me.bdEntidad.SavingChanges, AddressOf Contexto_SavingChanges
 
         ' Restoring the grid layout waits for Loaded, when the grids exist in the visual tree.
         AddHandler uc.Loaded, AddressOf usctrl_Cargado
@@ -362,13 +361,9 @@ Partial Public Class ApCabLin
     Public Function f1(Of T)() As T
 
 
-        Dim resultado As T
         ' Without a parameterless constructor, GetConstructor returns Nothing and Invoke throws
         ' NullReferenceException.
-        resultado = CType(GetType(T).GetConstructor(New Type() {}).Invoke(New Object() {}), T)
-
-
-        Return resultado
+        Return CType(GetType(T).GetConstructor(New Type() {}).Invoke(New Object() {}), T)
     End Function
     ''' <summary>
     ''' Instancia un tipo que se pasa como parámetro, devolviendo una instancia de ella.Solo funciona con clases que tengan Sub New sin parámetros pues llama a dicho contructor
